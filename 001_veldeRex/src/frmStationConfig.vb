@@ -1,0 +1,14 @@
+Public Class frmStationConfig
+
+    Private Sub btnSave_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
+        ' A blank password is replaced with the Default button's value before closing.
+        If txtSQLPassword.Text.Length = 0 Then
+            txtSQLPassword.Text = "<SQL_PASSWORD>"
+        End If
+        Me.Close()
+    End Sub
+
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDefault.Click
+        txtSQLPassword.Text = "<SQL_PASSWORD>"
+    End Sub
+End Class
