@@ -136,6 +136,7 @@ Public Class Globals
     Public Shared Sub DisableWireless()
         '/ Disables the Wireless adapter, if enabled.
         If Peripherals.GetPowerState("PCMCIA Slot0") = 1 Then
+            Peripherals.SetPowerState("PCMCIA Slot0", 0)
         End If
     End Sub
 

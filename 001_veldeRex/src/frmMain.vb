@@ -113,7 +113,7 @@ Public Class frmMain
     Private Sub main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' Non-admin users cannot reach the configuration or power screens.
-        If Not IsAdmin() Then
+        If Not IsAdmin Then
             btnConfig.Hide()
             btnPower.Hide()
         End If

@@ -20,9 +20,9 @@ Public Class printer
 
     Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
         If cmbPrinter.SelectedItem IsNot Nothing AndAlso CStr(cmbPrinter.SelectedItem).Trim <> "" Then
-            ' Options.Item maps a printer name to its port, and CurrentPrinter stores that port;
+            ' Options.GetPrinterPortByName maps a printer name to its port, and CurrentPrinter stores that port;
             ' -1 means no printer is chosen.
-            Options.CurrentPrinter = Options.Item(CStr(cmbPrinter.SelectedItem))
+            Options.CurrentPrinter = Options.GetPrinterPortByName(CStr(cmbPrinter.SelectedItem))
         Else
             Options.CurrentPrinter = -1
             End If
@@ -91,7 +91,7 @@ Public Class printer
         ' nothing selected.
         cmbPrinter.SelectedItem = Options.CurrentPrinterName
         txtName.Text = cmbPrinter.SelectedItem
-        txtPort.Text = Options.Item(CStr(cmbPrinter.SelectedItem))
+        txtPort.Text = Options.GetPrinterPortByName(CStr(cmbPrinter.SelectedItem))
         frm.Hide()
 
     End Sub
@@ -166,7 +166,7 @@ Public Class printer
     ''' </summary>
     Private Sub cmbPrinter_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbPrinter.SelectedIndexChanged
         txtName.Text = cmbPrinter.SelectedItem
-        txtPort.Text = Options.Item(CStr(cmbPrinter.SelectedItem))
+        txtPort.Text = Options.GetPrinterPortByName(CStr(cmbPrinter.SelectedItem))
         txtName.ReadOnly = True
         txtPort.ReadOnly = True
         btnAdd.Visible = False
@@ -186,7 +186,7 @@ Public Class printer
     Private Sub btnTestPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTestPrint.Click
         Dim RP As New ReceiptPrinter
         If Not cmbPrinter.SelectedItem Is Nothing Then
-            RP.TestPrint(Options.Item(CStr(Me.cmbPrinter.SelectedItem)), CStr(Me.cmbPrinter.SelectedItem))
+            RP.TestPrint(Options.GetPrinterPortByName(CStr(Me.cmbPrinter.SelectedItem)), CStr(Me.cmbPrinter.SelectedItem))
         Else
             MessageBox.Show("You must select a printer to test.", "Select Printer", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
         End If

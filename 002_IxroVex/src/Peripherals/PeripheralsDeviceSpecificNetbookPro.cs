@@ -1,6 +1,5 @@
 using System;
 using System.Runtime.InteropServices;
-using Microsoft.WindowsCE.Forms;
 using System.Windows.Forms;
 
 namespace IxroVex.Peripherals
