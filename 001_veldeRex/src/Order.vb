@@ -594,8 +594,10 @@ Public Class Order
                 ScanItem = FinalizeOrder()
                 If ScanItem = OrderMessage.OrderFinalized Then
                     ' Prints receipt number one below the current one, and only after a successful
-                    ' finalize. A failed finalize returns FinalizeFailure without printing.
-                    Return (PrintReceipt(Options.CurrentReceiptNumber - 1))
+                    ' finalize. A failed finalize returns FinalizeFailure without printing. The
+                    ' finalized order is returned as such, so the order screen closes; a receipt
+                    ' that did not print is reprinted from the main screen.
+                    PrintReceipt(Options.CurrentReceiptNumber - 1)
                 End If
             ElseIf UPCCode = Options.OrderCancelBarcode Then
                 ScanItem = CancelOrder()

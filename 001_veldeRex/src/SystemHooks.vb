@@ -16,7 +16,7 @@ Public Class SystemHooks
     Private Declare Function GetCapture Lib "CoreDll.Dll" () As IntPtr
     Private Declare Function SetCapture Lib "CoreDll.Dll" (ByVal IhWnd As IntPtr) As IntPtr
     Private Declare Function SHFullScreen Lib "aygshell.dll" Alias "SHFullScreen" (ByVal hwnd As IntPtr, ByVal state As Integer) As Boolean
-    Private Declare Function FindWindowW Lib "coredll.dll" (ByVal lpClass As String, ByVal lpWindow As String) As IntPtr
+    Private Declare Function FindWindowW Lib "coredll.dll" (<MarshalAs(UnmanagedType.LPWStr)> ByVal lpClass As String, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpWindow As String) As IntPtr
     Private Declare Function MoveWindow Lib "coredll.dll" (ByVal hwnd As IntPtr, ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal l As Integer, ByVal repaint As Integer) As IntPtr
     Private Declare Function RegisterWindowMessage Lib "CoreDll.Dll" (ByVal lpString As String) As Integer
     Private Declare Function GetLastError Lib "CoreDll.Dll" () As Integer

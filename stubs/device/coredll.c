@@ -200,9 +200,12 @@ int32_t CreateMutexW(void *attributes, int32_t owner, const char *name)
 
 int32_t GetLastError(void) { return last_error; }
 
-intptr_t FindWindowW(const char *window_class, const char *window_name)
+/* The taskbar is window 1; the device has no other window to find. */
+intptr_t FindWindowW(const uint16_t *window_class, const uint16_t *window_name)
 {
-    return window_class && strcmp(window_class, "HHTaskBar") == 0 ? 1 : 0;
+    char name[64];
+    wide_to_text(window_class, name, sizeof name);
+    return strcmp(name, "HHTaskBar") == 0 ? 1 : 0;
 }
 
 intptr_t MoveWindow(intptr_t hwnd, int32_t x, int32_t y, int32_t w, int32_t h, int32_t repaint)
