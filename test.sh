@@ -6,11 +6,14 @@ set -euo pipefail
 cd "$(dirname "$0")"
 bash build.sh
 runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe
-rm -rf test-run && mkdir -p test-run/ixrovex test-run/velderex
+# xunit runs in the folder of the tests' assembly, so each runs from a fresh copy of its build
+rm -rf test-run && mkdir test-run
+cp -r 002_IxroVex/tests/bin/Release/net48 test-run/ixrovex
+cp -r 001_veldeRex/tests/bin/Release/net48 test-run/velderex
 export LOCKDOWN_PASSWORD=test-password
 dotnet stubs/LockdownServer/bin/Release/net10.0/LockdownServer.dll --password "$LOCKDOWN_PASSWORD" --data test-run/server-data > test-run/server.log 2>&1 &
 server=$!
 trap 'kill $server 2>/dev/null || true' EXIT
 sleep 2
-(cd test-run/ixrovex && xvfb-run -a mono "$runner" ../../002_IxroVex/tests/bin/Release/net48/IxroVex.Tests.dll -noshadow)
-(cd test-run/velderex && xvfb-run -a mono "$runner" ../../001_veldeRex/tests/bin/Release/net48/veldeRex.Tests.dll -noshadow)
+xvfb-run -a mono "$runner" test-run/ixrovex/IxroVex.Tests.dll -noshadow
+xvfb-run -a mono "$runner" test-run/velderex/veldeRex.Tests.dll -noshadow

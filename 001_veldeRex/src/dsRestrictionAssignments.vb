@@ -265,7 +265,7 @@ Public Class dsRestrictionAssignments
             Me.Columns.Add(Me.columnComment)
             ' Adding a second row with an existing ID throws ConstraintException while
             ' EnforceConstraints is True.
-            Me.Constraints.Add(New System.Data.UniqueConstraint("Constraint1", New System.Data.DataColumn() {Me.columnRestrictionAssignmentID}))
+            Me.Constraints.Add(New System.Data.UniqueConstraint("Constraint1", New System.Data.DataColumn() {Me.columnRestrictionAssignmentID}, True))
             ' IDs are generated with the default seed 0 and step 1. For example, the first three
             ' added rows get 0, 1 and 2.
             Me.columnRestrictionAssignmentID.AutoIncrement = True

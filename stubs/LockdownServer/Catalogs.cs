@@ -1,5 +1,6 @@
 // Stand-in for the site's SQL Server: the catalogs, one SQLite file each in the data folder.
 using System.Globalization;
+using System.Text.RegularExpressions;
 using Microsoft.Data.Sqlite;
 
 namespace LockdownServer;
@@ -29,7 +30,8 @@ public static class Catalogs
             if (!File.Exists(schema)) schema = Path.Combine(here, "schema-" + catalog.TrimEnd("0123456789".ToCharArray()) + ".sql");
             using SqliteConnection c = Open(catalog, create: true);
             using SqliteCommand cmd = c.CreateCommand();
-            cmd.CommandText = File.ReadAllText(schema) + "\n" + File.ReadAllText(seed);
+            // Text compares without regard to case, as under SQL Server's default collation.
+            cmd.CommandText = Regex.Replace(File.ReadAllText(schema), @"\b(nvarchar|nchar)\(\d+\)", "$0 COLLATE NOCASE") + "\n" + File.ReadAllText(seed);
             cmd.ExecuteNonQuery();
         }
         if (!File.Exists(FileOf("master"))) Open("master", create: true).Dispose();

@@ -2,8 +2,8 @@
 ' here). Only the members the program calls. The work is handed on to SQLite: "Data Source=<path>"
 ' opens <path>, a file in the working folder; the password (pwd=) is not applied. Values come back
 ' typed by their column's declared type as SQL CE returns them; "?" binds by position, "@name" by
-' name; datetime columns compare as dates; failures raise SqlCeException, a corrupt file or one that
-' is no database with native error 25017.
+' name; datetime columns compare as dates and text without regard to case, as SQL CE's; failures
+' raise SqlCeException, a corrupt file or one that is no database with native error 25017.
 Imports System.Collections
 Imports System.Data.Common
 Imports System.Globalization
@@ -509,12 +509,13 @@ Namespace System.Data.SqlServerCe
 
         ''' <summary>
         ''' SQL CE's table definitions in SQLite's words: IDENTITY(s,i) becomes SQLite's own row key,
-        ''' and datetime columns compare as dates.
+        ''' datetime columns compare as dates, and text without regard to case.
         ''' </summary>
         Private Shared Function Translate(ByVal sql As String) As String
             If Regex.IsMatch(sql, "^\s*(CREATE\s+TABLE|ALTER\s+TABLE)", RegexOptions.IgnoreCase) Then
                 sql = Regex.Replace(sql, "\s+IDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\)", "", RegexOptions.IgnoreCase)
                 sql = Regex.Replace(sql, "\bdatetime\b", "datetime COLLATE CEDATE", RegexOptions.IgnoreCase)
+                sql = Regex.Replace(sql, "\b(nvarchar|nchar|ntext)\b(\s*\(\s*\d+\s*\))?", "$0 COLLATE NOCASE", RegexOptions.IgnoreCase)
             End If
             Return sql
         End Function
