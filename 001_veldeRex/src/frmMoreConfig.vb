@@ -34,13 +34,13 @@ Public Class frmMoreConfig
         txtOldTransactions.Text = Options.TransactionKeepThreshold
     End Sub
 
-    Private Sub chkRequire_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkRequire.CheckStateChanged
+    Private Sub chkRequire_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkRequire.CheckStateChanged, chkRequire.CheckedChanged
         ' CheckState converts to Boolean: Unchecked (0) disables the box, while Checked or
-        ' Indeterminate enables it.
+        ' Indeterminate enables it. Mono raises only CheckedChanged when the box is ticked.
         txtRequire.Enabled = chkRequire.CheckState
     End Sub
 
-    Private Sub chkSuggest_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkSuggest.CheckStateChanged
+    Private Sub chkSuggest_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkSuggest.CheckStateChanged, chkSuggest.CheckedChanged
         txtSuggest.Enabled = chkSuggest.CheckState
     End Sub
 

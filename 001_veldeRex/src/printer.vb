@@ -174,8 +174,8 @@ Public Class printer
         btnNew.Visible = True
     End Sub
 
-    Private Sub chkShowAvailable_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkShowAvailable.CheckStateChanged
-        ' Indeterminate also counts as True.
+    Private Sub chkShowAvailable_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkShowAvailable.CheckStateChanged, chkShowAvailable.CheckedChanged
+        ' Indeterminate also counts as True. Mono raises only CheckedChanged when the box is ticked.
         PollDevices = CBool(chkShowAvailable.CheckState)
     End Sub
 

@@ -16,6 +16,9 @@ Friend Module Handheld
         Globals.Options.HandheldCode = "12"
         Globals.Options.WirelessWaitTime = "0"
         Globals.InitializeRemoteDB(Password)
+        ' As a login leaves them.
+        Globals.UserID = 1
+        Globals.UserName = "ADMIN"
         _started = True
         Sync()
     End Sub
@@ -41,5 +44,44 @@ Friend Module Handheld
         File.WriteAllText("COM3", "")
         Options.CurrentPrinter = "3"
         Return "COM3"
+    End Function
+End Module
+
+''' <summary>A person at the handheld: scans fed to the scanner's pipe, and a screen left to run.</summary>
+Friend Module Person
+    ''' <summary>The test's thread becomes a UI thread, as the program's is: scan events come to it.</summary>
+    Friend Sub AtTheHandheld()
+        Threading.SynchronizationContext.SetSynchronizationContext(New Windows.Forms.WindowsFormsSynchronizationContext())
+    End Sub
+
+    Friend Sub Scan(ByVal Barcode As String)
+        Dim wait As Stopwatch = Stopwatch.StartNew()
+        While Not File.Exists("SCN1") And wait.ElapsedMilliseconds < 5000
+            Windows.Forms.Application.DoEvents()
+        End While
+        Using pipe As New StreamWriter(New FileStream("SCN1", FileMode.Open, FileAccess.Write))
+            pipe.WriteLine(Barcode)
+        End Using
+        ' Down, the barcode, and Up after the trigger's release.
+        WaitUntil(Function() False, 600)
+    End Sub
+
+    ''' <summary>Lets the screens run until the condition holds or the time is up.</summary>
+    Friend Function WaitUntil(ByVal Condition As Func(Of Boolean), Optional ByVal Milliseconds As Integer = 5000) As Boolean
+        Dim wait As Stopwatch = Stopwatch.StartNew()
+        Do
+            Windows.Forms.Application.DoEvents()
+            If Condition() Then Return True
+            Threading.Thread.Sleep(10)
+        Loop While wait.ElapsedMilliseconds < Milliseconds
+        Return Condition()
+    End Function
+
+    Friend Function Printed() As String
+        Return File.ReadAllText("COM3")
+    End Function
+
+    Friend Function DeviceLog() As String
+        Return If(File.Exists("device.log"), File.ReadAllText("device.log"), "")
     End Function
 End Module
