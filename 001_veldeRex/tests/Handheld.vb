@@ -39,6 +39,14 @@ Friend Module Handheld
         Return r
     End Function
 
+    ''' <summary>Sells Qty soaps to the resident and finalizes the order; gives its receipt number.</summary>
+    Friend Function SoldReceipt(ByVal Qty As Integer) As Integer
+        Dim o As New Order(Resident)
+        o.ScanItem(Soap, Qty)
+        o.FinalizeOrder()
+        Return Options.CurrentReceiptNumber - 1
+    End Function
+
     ''' <summary>The printer on port 3, whose device file receives what is printed; emptied.</summary>
     Friend Function Printer() As String
         File.WriteAllText("COM3", "")

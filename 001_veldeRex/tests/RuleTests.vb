@@ -4,6 +4,13 @@ Public Class RuleTests
         Handheld.Start()
     End Sub
 
+    ''' <summary>A resident of the handheld alone, with $10.00 and no orders.</summary>
+    Private Shared Function Newcomer() As Integer
+        Db.SqlNonQuery("DELETE FROM Entities WHERE EntityID = 3")
+        Db.SqlNonQuery("INSERT INTO Entities VALUES (3, 'POE, EDGAR', 111223333, '1003', 'A', '1', '2', '3', '1985-03-04', 'M', 1, 1000, 0)")
+        Return 3
+    End Function
+
     Private Shared Function Line(ByVal Price As Integer, ByVal TaxRate As Integer, ByVal Qty As Integer) As OrderLineItem
         Return New OrderLineItem With {.Product = New Product With {.Name = "X", .Price = Price, .TaxRate = TaxRate, .Upc = "X", .ProductID = 1}, .Qty = Qty, .EntityID = Resident}
     End Function
@@ -30,7 +37,7 @@ Public Class RuleTests
         Dim limit As Integer = Options.SpendingLimit
         Try
             Options.SpendingLimit = 1000000
-            Dim o As New Order(Resident)
+            Dim o As New Order(Newcomer())
             Assert.Equal(Order.OrderMessage.Success, o.ScanItem(Soap, 3))
             Assert.Equal(Order.OrderMessage.ItemAddError, o.ScanItem(Soap, 99))
             Assert.Equal("LOW BALANCE", o.LastError)
@@ -60,7 +67,7 @@ Public Class RuleTests
     Public Sub RestrictionLimitsCutTheQuantityAndARestrictionPriceListPricesTheOrder()
         Try
             Restrict(RestrictionCheck.RestrictionLimitType.SingleProduct, 2, -1)
-            Dim o As New Order(Resident)
+            Dim o As New Order(Newcomer())
             Assert.Equal(Order.OrderMessage.Restricted, o.ScanItem(Soap, 5))
             Assert.Equal("Restricted", o.LastError)
             Assert.Equal(2, CType(o.OrderHash(Soap), OrderLineItem).Qty)
@@ -68,7 +75,7 @@ Public Class RuleTests
             ' At most 4.00 for all products with tax: two soaps (3.21) fit, three (4.82) do not.
             dsRestrictions.Clear()
             Restrict(RestrictionCheck.RestrictionLimitType.TotalAllProducts, -1, 400)
-            o = New Order(Resident)
+            o = New Order(Newcomer())
             Assert.Equal(Order.OrderMessage.Restricted, o.ScanItem(Soap, 3))
             Assert.Equal(2, CType(o.OrderHash(Soap), OrderLineItem).Qty)
 
@@ -77,7 +84,7 @@ Public Class RuleTests
             Db.SqlNonQuery("INSERT INTO ProductPricing VALUES (90, 9, 1, 99, 0, 0)")
             LoadPricing()
             Restrict(RestrictionCheck.RestrictionLimitType.SingleProduct, -1, -1, 9)
-            o = New Order(Resident)
+            o = New Order(Newcomer())
             Assert.Equal(Order.OrderMessage.Success, o.ScanItem(Soap, 2))
             Assert.Equal(198, CType(o.OrderHash(Soap), OrderLineItem).Total)
         Finally

@@ -39,10 +39,7 @@ Public Class ScreenTests
     <Fact>
     Public Sub MainScreenRefusesAnUnknownWristbandAndReprintsTheLastReceipt()
         Handheld.Printer()
-        Dim o As New Order(Resident)
-        o.ScanItem(Soap, 1)
-        o.FinalizeOrder()
-        Dim last As Integer = Options.CurrentReceiptNumber - 1
+        Dim last As Integer = SoldReceipt(1)
         AtTheHandheld()
         Dim f As New frmMain
         f.Show()
@@ -79,10 +76,7 @@ Public Class ScreenTests
     <Fact>
     Public Sub ReceiptsOfAResidentAreListedAndTheChosenOneReprinted()
         Handheld.Printer()
-        Dim o As New Order(Resident)
-        o.ScanItem(Soap, 4)
-        o.FinalizeOrder()
-        Dim last As Integer = Options.CurrentReceiptNumber - 1
+        Dim last As Integer = SoldReceipt(4)
         Globals.IsAdmin = True
         Dim list As New ReceiptList
         list.GetReceipts("1001")

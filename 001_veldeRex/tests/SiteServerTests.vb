@@ -45,9 +45,7 @@ Public Class SiteServerTests
 
     <Fact>
     Public Sub TransactionsSyncUploadsFinalizedRowsOnceAndMarksThemSyncedInBothDatabases()
-        Dim o As New Order(Resident)
-        o.ScanItem(Soap, 1)
-        o.FinalizeOrder()
+        SoldReceipt(1)
         Dim before As Integer = Uploaded()
         Dim pending As Integer = Db.SQLScalar("SELECT COUNT(*) FROM Transactions WHERE IsSynced = 0 AND DateFinalized IS NOT NULL")
         Assert.True(pending > 0)
