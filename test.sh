@@ -6,7 +6,8 @@ set -euo pipefail
 cd "$(dirname "$0")"
 bash build.sh
 runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe
-# xunit runs in the folder of the tests' assembly, so each runs from a fresh copy of its build
+# xunit runs in the folder of the tests' assembly, so each runs from a fresh copy of its build;
+# in the runner's own AppDomain, as unloading one hangs Mono now and then
 rm -rf test-run && mkdir test-run
 cp -r 002_IxroVex/tests/bin/Release/net48 test-run/ixrovex
 cp -r 001_veldeRex/tests/bin/Release/net48 test-run/velderex
@@ -15,5 +16,5 @@ dotnet stubs/LockdownServer/bin/Release/net10.0/LockdownServer.dll --password "$
 server=$!
 trap 'kill $server 2>/dev/null || true' EXIT
 sleep 2
-xvfb-run -a mono "$runner" test-run/ixrovex/IxroVex.Tests.dll -noshadow
-xvfb-run -a mono "$runner" test-run/velderex/veldeRex.Tests.dll -noshadow
+xvfb-run -a mono "$runner" test-run/ixrovex/IxroVex.Tests.dll -appdomains denied
+xvfb-run -a mono "$runner" test-run/velderex/veldeRex.Tests.dll -appdomains denied
