@@ -20,8 +20,8 @@ Public Class printer
 
     Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
         If cmbPrinter.SelectedItem IsNot Nothing AndAlso CStr(cmbPrinter.SelectedItem).Trim <> "" Then
-            ' Options.GetPrinterPortByName maps a printer name to its port, and CurrentPrinter stores that port;
-            ' -1 means no printer is chosen.
+            ' Options.GetPrinterPortByName maps a printer name to its port, and CurrentPrinter stores
+            ' that port; -1 means no printer is chosen.
             Options.CurrentPrinter = Options.GetPrinterPortByName(CStr(cmbPrinter.SelectedItem))
         Else
             Options.CurrentPrinter = -1

@@ -35,7 +35,6 @@ public static class Sql
 {
     public static IEnumerable<Result> Run(Session session, string batch, Dictionary<string, object> parameters)
     {
-        if (Environment.GetEnvironmentVariable("LOCKDOWN_TRACE") != null) Console.Error.WriteLine("batch: " + batch);
         foreach (string statement in Split(batch))
         {
             Result r = RunOne(session, statement.Trim(), parameters);

@@ -25,7 +25,7 @@ namespace IxroVex.Peripherals
         }
 
         /// <summary>The device's OEM string, such as "Model 7525".</summary>
-        public static string ModelName()
+        private static string ModelName()
         {
             StringBuilder oem = new StringBuilder(128);
             if (!SystemParametersInfo(SPI_GETOEMINFO, oem.Capacity, oem, 0))

@@ -14,7 +14,6 @@ namespace IxroVex.Power
             BatteryMaximumState = 0x01,
             BatteryLowState = 0x02,
             BatteryCriticalLowState = 0x04,
-            BatteryChargingState = 0x08,
             BatteryNotPresentState = 0x80,
             BatteryUnknownState = 0xFF,
         }
