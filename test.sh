@@ -16,5 +16,7 @@ dotnet stubs/LockdownServer/bin/Release/net10.0/LockdownServer.dll --password "$
 server=$!
 trap 'kill $server 2>/dev/null || true' EXIT
 sleep 2
-xvfb-run -a mono "$runner" test-run/ixrovex/IxroVex.Tests.dll -appdomains denied
-xvfb-run -a mono "$runner" test-run/velderex/veldeRex.Tests.dll -appdomains denied
+xvfb-run -a mono "$runner" test-run/ixrovex/IxroVex.Tests.dll -appdomains denied | tee test-run/results.txt
+xvfb-run -a mono "$runner" test-run/velderex/veldeRex.Tests.dll -appdomains denied | tee -a test-run/results.txt
+awk '/Total:/ { gsub(",", ""); for (i = 1; i < NF; i++) { if ($i == "Total:") t += $(i + 1); if ($i == "Failed:" || $i == "Errors:") f += $(i + 1) } }
+     END { print "tests: " t - f " passed, " f " failed" }' test-run/results.txt
