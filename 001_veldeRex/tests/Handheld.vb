@@ -32,9 +32,14 @@ Friend Module Handheld
         LoadPricing()
     End Sub
 
-    ''' <summary>A connection to a catalog of the site's server, as the program opens them.</summary>
+    ''' <summary>The connection string of a catalog of the site's server, as the program writes them.</summary>
+    Friend Function ConnectionString(ByVal Catalog As String) As String
+        Return "data source=""localhost\pridelor"";initial catalog=" & Catalog & ";User ID=sa;Password=" & Password & ";"
+    End Function
+
+    ''' <summary>An open connection to a catalog of the site's server.</summary>
     Friend Function Site(ByVal Catalog As String) As RemoteDatabase
-        Dim r As New RemoteDatabase("data source=""localhost\pridelor"";initial catalog=" & Catalog & ";User ID=sa;Password=" & Password & ";")
+        Dim r As New RemoteDatabase(ConnectionString(Catalog))
         r.OpenConnection()
         Return r
     End Function

@@ -84,7 +84,7 @@ Public Class SiteServerTests
     End Sub
 
     Private Shared Function Sites() As DatabaseTest
-        Return New DatabaseTest(DataProviderType.SQLSERVER, "data source=""localhost\pridelor"";initial catalog=TFSites;User ID=sa;Password=" & Handheld.Password & ";")
+        Return New DatabaseTest(DataProviderType.SQLSERVER, Handheld.ConnectionString("TFSites"))
     End Function
 
     <Fact>
@@ -130,7 +130,7 @@ Public Class SiteServerTests
         Dim folder As String = Directory.GetCurrentDirectory()
         dt.Backup("TFSites", folder, "backup password")
         dt.Attach("TFSitesRestored", Path.Combine(folder, "TFSites.bak"), "")
-        Dim restored As New DatabaseTest(DataProviderType.SQLSERVER, "data source=""localhost\pridelor"";initial catalog=TFSitesRestored;User ID=sa;Password=" & Handheld.Password & ";")
+        Dim restored As New DatabaseTest(DataProviderType.SQLSERVER, Handheld.ConnectionString("TFSitesRestored"))
         Assert.Equal("MAIN", restored.SQLScalar("SELECT Code FROM Sites WHERE SiteID = 1"))
         dt.Detach("TFSitesRestored")
         SqlConnection.ClearAllPools()

@@ -40,7 +40,7 @@ public class Session
                     case SQL_BATCH: Batch(message); break;
                     case RPC: Rpc(message); break;
                     case TRANSACTION_MANAGER: TransactionRequest(message); break;
-                    case ATTENTION: Send(Done(DONE_ATTN, 0, 0xFD)); break;
+                    case ATTENTION: Tokens t = new Tokens(); t.Done(DONE_ATTN, 0, 0, 0xFD); Send(t.ToArray()); break;
                 }
             }
         }
@@ -176,13 +176,6 @@ public class Session
             t.Done(DONE_ERROR, 0, 0, inProc ? (byte)0xFE : (byte)0xFD);
         }
         Send(t.ToArray());
-    }
-
-    private byte[] Done(ushort status, long count, byte token)
-    {
-        Tokens t = new Tokens();
-        t.Done(status, 0, count, token);
-        return t.ToArray();
     }
 
     private void Rpc(byte[] m)
