@@ -148,6 +148,7 @@ Public Class DatabaseTest
     Public Function TestConnection() As Boolean
         Me.JoinConnection()
         Me.CloseConnection()
+        Return True
     End Function
 
     'Private sub to handle retrieving and opening the connection to the DB
@@ -201,7 +202,7 @@ Public Class DatabaseTest
         Select Case _Provider
             Case DataProviderType.SQLSERVER
                 ' The adapter keeps the caller's text, not the upper-cased key.
-                Adapter = New SqlDataAdapter(SelectCommand, CType(_Connection, SqlConnection))
+                Adapter = New SqlDataAdapter(SelectCommand, CType(Connection, SqlConnection))
             Case Else
                 Throw New Exception("Invalid Provider Type")
         End Select
@@ -454,7 +455,7 @@ Public Class DatabaseTest
                 bIntermediateWhere = False
                 ' bOrderAdded is shared through the recursion, so " ORDER BY " is written once
                 ' across all groups.
-                sGroupAdd = SearchGroupString(cmdFind, ChildGroup, bIntermediateWhere, bOrderAdded, sWhereSQL, sOrderSQL)
+                sGroupAdd = SearchGroupString(cmdFind, ChildGroup, bIntermediateWhere, bOrderAdded, sFromSQL, sOrderSQL)
                 If sGroupAdd.Length > 0 Then
                     If sIntermediate.Length > 0 Then
                         If Group.Logical = SearchParameterGroup.LogicalOperationEnum.AndOperation Then

@@ -57,6 +57,10 @@ Public Class ScreenTests
         AtTheHandheld()
         Dim f As New frmOrder With {.CustomerID = Resident, .CustomerName = "DOE, JOHN"}
         f.Show()
+        Dim log As Integer = DeviceLog().Length
+        Scan("555")
+        Assert.True(WaitUntil(Function() DeviceLog().Substring(log).Contains("BeepScanError")))
+        log = DeviceLog().Length
         Scan(Soap)
         Scan(Soap)
         Scan(Soap)
@@ -68,6 +72,7 @@ Public Class ScreenTests
         Assert.Equal("3.21", f.lblTotalPrice.Text)
         Scan(Options.FinalizeBarcode)
         Assert.True(WaitUntil(Function() Not f.Visible))
+        Assert.DoesNotContain("BeepScanError", DeviceLog().Substring(log))
         Assert.Equal(2, Db.SQLScalar("SELECT Qty FROM Transactions WHERE ReceiptNumber = " & receipt))
         Assert.Contains("Receipt Number: " & receipt, Printed())
         Assert.Contains("TOTAL NUMBER OF ITEMS SOLD = 2", Printed())

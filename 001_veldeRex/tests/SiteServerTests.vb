@@ -107,10 +107,24 @@ Public Class SiteServerTests
     End Sub
 
     <Fact>
+    Public Sub TableJoinedInAChildGroupIsAddedToTheFromList()
+        Dim dt As New DatabaseTest(DataProviderType.SQLSERVER, Handheld.ConnectionString("TFSiteDB1"))
+        Dim da As New SqlDataAdapter("SELECT Products.* FROM Products", CType(dt.JoinConnection(), SqlConnection))
+        Dim ds As New DataSet
+        dt.AddSelectGroup(1, 0, SearchParameterGroup.LogicalOperationEnum.AndOperation)
+        dt.AddSelectParameter("ProductUPCs", Nothing, SearchParameter.ParamTestEnum.NoTest, SearchParameter.OrderCriteriaEnum.None, True, 1)
+        dt.AddSelectParameter("ProductUPCs.ProductID = Products.ProductID", Nothing, SearchParameter.ParamTestEnum.Passthrough, SearchParameter.OrderCriteriaEnum.None, False, 1)
+        dt.AddSelectParameter("UPC", Soap, SearchParameter.ParamTestEnum.Equal, SearchParameter.OrderCriteriaEnum.None, False, 1)
+        dt.DBSelectQuery(True, ds, da)
+        dt.CloseConnection()
+        Assert.Equal(1, ds.Tables(0).Rows.Count)
+        Assert.Equal("SOAP", ds.Tables(0).Rows(0)("TinyDescription"))
+    End Sub
+
+    <Fact>
     Public Sub DataSetUpdatedThroughTheCommandBuilderIsReadBack()
+        Sites().SQLNonQuery("DELETE FROM Sites WHERE Code = 'WEST'")
         Dim dt As DatabaseTest = Sites()
-        dt.SQLNonQuery("DELETE FROM Sites WHERE Code = 'WEST'")
-        dt.JoinConnection()
         Dim ds As DataSet = dt.GetDataSet("SELECT * FROM Sites")
         Dim row As DataRow = ds.Tables(0).NewRow()
         row("Name") = "West Wing"
@@ -119,7 +133,6 @@ Public Class SiteServerTests
         ds.Tables(0).Rows.Add(row)
         ds.Tables(0).Select("SiteID = 1")(0)("Name") = "Main Facility"
         dt.UpdateDataSet(ds, "SELECT * FROM Sites")
-        dt.CloseConnection()
         Assert.Equal("West Wing", dt.SQLScalar("SELECT Name FROM Sites WHERE Code = 'WEST'"))
         Assert.Equal(True, dt.SQLScalar("SELECT IsActive FROM Sites WHERE Code = 'WEST'"))
     End Sub

@@ -32,13 +32,13 @@ namespace IxroVex.Barcode
 
     /// <summary>
     /// The barcode scanner, read from the scanner driver "SCN1:". Every enabled Scanner gets each
-    /// scan: trigger Down, the barcode, then trigger Up when the trigger is released. Events are
-    /// raised on the thread that created the Scanner (the UI thread of a form).
+    /// scan: trigger Down, the barcode, then trigger Up once the barcode has been handled. Events
+    /// are raised on the thread that created the Scanner (the UI thread of a form).
     /// </summary>
     public class Scanner
     {
         private const string DEVICE = "SCN1:";
-        /// <summary>How long the trigger stays down after the barcode is read, in milliseconds.</summary>
+        /// <summary>How long the trigger stays down after the barcode is handled, in milliseconds.</summary>
         private const int TRIGGER_RELEASE_DELAY = 300;
 
         private static readonly List<WeakReference> _scanners = new List<WeakReference>();
@@ -101,6 +101,14 @@ namespace IxroVex.Barcode
                 {
                     s.Post(s.RaiseTrigger, TriggerState.Down);
                     s.Post(s.RaiseComplete, text);
+                }
+                // A screen that checks for its scan a while after Down (the order screen's trigger
+                // timer) must find it there before Up, however long its handler takes.
+                foreach (Scanner s in enabled)
+                {
+                    ManualResetEvent handled = new ManualResetEvent(false);
+                    s.Post(h => h.Set(), handled);
+                    handled.WaitOne();
                 }
                 Thread.Sleep(TRIGGER_RELEASE_DELAY);
                 foreach (Scanner s in enabled)
