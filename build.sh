@@ -8,7 +8,7 @@ for p in 001_veldeRex/src/veldeRex.vbproj 001_veldeRex/tests/veldeRex.Tests.vbpr
   dotnet build "$p" -c Release -v q -nologo
 done
 for out in 001_veldeRex/src/bin/Release/net48 001_veldeRex/tests/bin/Release/net48 002_IxroVex/tests/bin/Release/net48; do
-  for lib in coredll PtxPinvokeSdk DorrafenPinvokeSdk; do
+  for lib in coredll DorrafenPinvokeSdk; do
     gcc -shared -fPIC -O2 -Wall -o "$out/lib$lib.so" "stubs/device/$lib.c"
   done
 done

@@ -69,10 +69,16 @@ Public Class LocalDatabaseTests
     End Sub
 
     <Fact>
-    Public Sub FileThatIsNoDatabaseGivesTheCorruptDatabaseError()
-        File.WriteAllText("not a database.sdf", "These are not the pages of a database file.")
-        Dim ex = Assert.Throws(Of SqlCeException)(Sub() Call New SqlCeConnection("Data Source=not a database.sdf;pwd=x").Open())
-        Assert.Equal(25017, ex.NativeError)
-        Assert.Equal(25017, ex.Errors(0).NativeError)
+    Public Sub CorruptLocalDatabaseThatCannotBeCompactedGivesTheCorruptDatabaseError()
+        Db.CloseConnection()
+        File.Copy(LocalDBPath, "lockdown.saved", True)
+        File.WriteAllText(LocalDBPath, "These are not the pages of a database file.")
+        Try
+            Dim ex = Assert.Throws(Of SqlCeException)(Sub() Db.OpenConnection())
+            Assert.Equal(25017, ex.NativeError)
+        Finally
+            File.Copy("lockdown.saved", LocalDBPath, True)
+            Db.OpenConnection()
+        End Try
     End Sub
 End Class

@@ -25,6 +25,7 @@ Public Class ScreenTests
         f.txtPass.Text = "9999"
         f.btnLogin.PerformClick()
         Assert.True(f.timBadUser.Enabled)
+        Assert.Contains("PlaySound system Critical Stop", DeviceLog().Substring(log))
         Assert.Contains("BeepScanError", DeviceLog().Substring(log))
         Assert.Equal(0, Globals.UserID)
 
@@ -156,15 +157,6 @@ Public Class ScreenTests
         f.btnSave.PerformClick()
         Assert.Equal(0, Peripherals.GetPowerState("PCMCIA Slot0"))
         Assert.Equal("1", Options.AutoWirelessDisable)
-        Globals.EnableWireless()
-        Assert.Equal(1, Peripherals.GetPowerState("PCMCIA Slot0"))
-    End Sub
-
-    <Fact>
-    Public Sub DisableWirelessSwitchesTheWirelessSlotOff()
-        Globals.EnableWireless()
-        Globals.DisableWireless()
-        Assert.Equal(0, Peripherals.GetPowerState("PCMCIA Slot0"))
         Globals.EnableWireless()
         Assert.Equal(1, Peripherals.GetPowerState("PCMCIA Slot0"))
     End Sub

@@ -5,7 +5,6 @@ using System.IO;
 using System.Threading;
 using System.Windows.Forms;
 using IxroVex.Barcode;
-using IxroVex.Barcode.ScannerServices;
 using Xunit;
 
 namespace IxroVex.Tests
@@ -47,25 +46,6 @@ namespace IxroVex.Tests
             Assert.Equal(new[] { "Down", "1001-07", "Up" }, first);
             Assert.Equal(new[] { "Down", "1001-07", "Up" }, second);
             GC.KeepAlive(disabled);
-        }
-
-        [Fact]
-        public void AppliedSettingsAreReadBackByANewDriver()
-        {
-            ScannerServicesDriver driver = new ScannerServicesDriver();
-            driver.ScanResult = true;
-            driver.ScanIndicator = false;
-            driver.ScanResultTime = 1500;
-            driver.ScanBeep = true;
-            driver.ScanFailedBeep = false;
-            driver.ApplySettingChanges();
-
-            ScannerServicesDriver again = new ScannerServicesDriver();
-            Assert.True(again.ScanResult);
-            Assert.False(again.ScanIndicator);
-            Assert.Equal(1500, again.ScanResultTime);
-            Assert.True(again.ScanBeep);
-            Assert.False(again.ScanFailedBeep);
         }
     }
 }

@@ -77,12 +77,6 @@ Namespace System.Data.SqlServerCe
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _errors.Count
-            End Get
-        End Property
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return _errors.GetEnumerator()
         End Function
@@ -553,9 +547,6 @@ Namespace System.Data.SqlServerCe
             ElseIf TypeOf value Is DateTime Then
                 Dim text() As Byte = Sqlite.Utf8(CDate(value).ToString("yyyy-MM-dd HH:mm:ss.FFFFFFF", CultureInfo.InvariantCulture).TrimEnd("."c))
                 Sqlite.sqlite3_bind_text(stmt, i, text, text.Length - 1, Sqlite.Transient)
-            ElseIf TypeOf value Is Byte() Then
-                Dim bytes() As Byte = CType(value, Byte())
-                Sqlite.sqlite3_bind_blob(stmt, i, bytes, bytes.Length, Sqlite.Transient)
             Else
                 Dim text() As Byte = Sqlite.Utf8(CStr(value))
                 Sqlite.sqlite3_bind_text(stmt, i, text, text.Length - 1, Sqlite.Transient)
@@ -721,7 +712,6 @@ Namespace System.Data.SqlServerCe
             Select Case Sqlite.sqlite3_column_type(_stmt, ordinal)
                 Case Sqlite.SQLITE_INTEGER : Return If(IsInteger(Sqlite.sqlite3_column_int64(_stmt, ordinal)), GetType(Integer), GetType(Long))
                 Case Sqlite.SQLITE_FLOAT : Return GetType(Double)
-                Case Sqlite.SQLITE_BLOB : Return GetType(Byte())
                 Case Else : Return GetType(String)
             End Select
         End Function
@@ -734,11 +724,6 @@ Namespace System.Data.SqlServerCe
             Dim storage As Integer = Sqlite.sqlite3_column_type(_stmt, ordinal)
             If storage = Sqlite.SQLITE_NULL Then Return DBNull.Value
             Dim type As Type = GetFieldType(ordinal)
-            If storage = Sqlite.SQLITE_BLOB Then
-                Dim bytes(Sqlite.sqlite3_column_bytes(_stmt, ordinal) - 1) As Byte
-                Runtime.InteropServices.Marshal.Copy(Sqlite.sqlite3_column_blob(_stmt, ordinal), bytes, 0, bytes.Length)
-                Return bytes
-            End If
             Dim text As String = Sqlite.Text(Sqlite.sqlite3_column_text(_stmt, ordinal), Sqlite.sqlite3_column_bytes(_stmt, ordinal))
             If type Is GetType(String) Then Return text
             If type Is GetType(DateTime) Then Return DateTime.Parse(text)

@@ -12,7 +12,6 @@ Namespace System.Data.SqlServerCe
         Public Const SQLITE_INTEGER As Integer = 1
         Public Const SQLITE_FLOAT As Integer = 2
         Public Const SQLITE_TEXT As Integer = 3
-        Public Const SQLITE_BLOB As Integer = 4
         Public Const SQLITE_NULL As Integer = 5
         Public Const SQLITE_CORRUPT As Integer = 11
         Public Const SQLITE_CONSTRAINT As Integer = 19
@@ -62,9 +61,6 @@ Namespace System.Data.SqlServerCe
         Public Shared Function sqlite3_bind_text(ByVal stmt As IntPtr, ByVal index As Integer, ByVal value As Byte(), ByVal n As Integer, ByVal destructor As IntPtr) As Integer
         End Function
         <DllImport("sqlite3", CallingConvention:=CallingConvention.Cdecl)>
-        Public Shared Function sqlite3_bind_blob(ByVal stmt As IntPtr, ByVal index As Integer, ByVal value As Byte(), ByVal n As Integer, ByVal destructor As IntPtr) As Integer
-        End Function
-        <DllImport("sqlite3", CallingConvention:=CallingConvention.Cdecl)>
         Public Shared Function sqlite3_column_count(ByVal stmt As IntPtr) As Integer
         End Function
         <DllImport("sqlite3", CallingConvention:=CallingConvention.Cdecl)>
@@ -84,9 +80,6 @@ Namespace System.Data.SqlServerCe
         End Function
         <DllImport("sqlite3", CallingConvention:=CallingConvention.Cdecl)>
         Public Shared Function sqlite3_column_text(ByVal stmt As IntPtr, ByVal i As Integer) As IntPtr
-        End Function
-        <DllImport("sqlite3", CallingConvention:=CallingConvention.Cdecl)>
-        Public Shared Function sqlite3_column_blob(ByVal stmt As IntPtr, ByVal i As Integer) As IntPtr
         End Function
         <DllImport("sqlite3", CallingConvention:=CallingConvention.Cdecl)>
         Public Shared Function sqlite3_column_bytes(ByVal stmt As IntPtr, ByVal i As Integer) As Integer
