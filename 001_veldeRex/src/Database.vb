@@ -677,18 +677,22 @@ Public Class Database
     Dim svgPurchaseQty As Integer
     Dim sqlQuery As String
 
-    ' ExecuteScalar returns the Qty of the first matching row only.
-    sqlQuery = "SELECT Qty FROM Transactions WHERE ProductID = " & ProductID & " AND EntityID = " & EntityID & " AND ReceiptNumber = " & Options.CurrentReceiptNumber & " AND DateFinalized IS NULL"
-    svgPurchaseQty = CInt(SQLScalar(sqlQuery))
+    ' ExecuteScalar returns the first matching row only; that row alone is changed.
+    sqlQuery = "SELECT TransactionID FROM Transactions WHERE ProductID = " & ProductID & " AND EntityID = " & EntityID & " AND ReceiptNumber = " & Options.CurrentReceiptNumber & " AND DateFinalized IS NULL"
+    Dim cmd As New SqlCeCommand("SELECT Qty FROM Transactions WHERE TransactionID = @TransactionID", _DbConnection)
+    cmd.Parameters.Add(New SqlCeParameter("@TransactionID", CInt(SQLScalar(sqlQuery))))
+    If _TransactionInProgress Then cmd.Transaction = _Txn
+    svgPurchaseQty = CInt(cmd.ExecuteScalar())
 
     ' Example: with 3 held, removing 3 deletes the row, and removing 1 updates it to 2.
     If (svgPurchaseQty - Qty = 0) Then
-      sqlQuery = "DELETE FROM Transactions WHERE ProductID = " & ProductID & " AND EntityID = " & EntityID & " AND ReceiptNumber = " & Options.CurrentReceiptNumber & " AND IsSynced = 0"
-      SqlNonQuery(sqlQuery)
+      cmd.CommandText = "DELETE FROM Transactions WHERE TransactionID = @TransactionID AND IsSynced = 0"
+      cmd.ExecuteNonQuery()
 
     Else
-      sqlQuery = "UPDATE Transactions SET qty = qty - " & Qty & " WHERE ProductID = " & ProductID & " AND EntityID = " & EntityID & " AND ReceiptNumber = " & Options.CurrentReceiptNumber & " AND DateFinalized IS NULL AND IsSynced = 0"
-      SqlNonQuery(sqlQuery)
+      cmd.CommandText = "UPDATE Transactions SET qty = qty - @Qty WHERE TransactionID = @TransactionID AND IsSynced = 0"
+      cmd.Parameters.Add(New SqlCeParameter("@Qty", Qty))
+      cmd.ExecuteNonQuery()
     End If
   End Sub
 
@@ -983,223 +987,226 @@ Public Class Database
     Dim row As DataRow
     Dim sql As String
     RemoteDB.OpenConnection()
-    ' Every table added by GetDataSetSchema reaches UpdateTables, even when no rows are loaded for
-    ' it. A refreshed table that stays empty here is therefore emptied locally.
-    GetDataSetSchema(ds)
-    row = ds.Tables.Item("Users").NewRow
+    Try
+      ' Every table added by GetDataSetSchema reaches UpdateTables, even when no rows are loaded for
+      ' it. A refreshed table that stays empty here is therefore emptied locally.
+      GetDataSetSchema(ds)
+      row = ds.Tables.Item("Users").NewRow
 
-    ' this first big chunk of code copies all the tables except orders into our dataset
-    For Each table As String In _Tables
-      ' Tables without a case here are skipped in this pass: Entities, Products, Registry and
-      ' Transactions. Entities and Products are loaded further down.
-      Select Case table
-        Case "Users"
-          FieldArray = _UserFields
-        Case "ProductGroups"
-          FieldArray = _ProductGroupsFields
-        Case "ProductPricing"
-          FieldArray = _ProductPricingFields
-        Case "ProductUPCs"
-          FieldArray = _ProductUPCsFields
-        Case "RestrictionAssignments"
-          FieldArray = _RestrictionAssignmentsFields
-        Case "RestrictionLimits"
-          FieldArray = _RestrictionLimitsFields
-        Case "RestrictionRules"
-          FieldArray = _RestrictionRulesFields
-        Case "Restrictions"
-          FieldArray = _RestrictionsFields
-        Case Else
-          FirstTable = True
-      End Select
-      If Not FirstTable Then
-        Dim whereclause As String
+      ' this first big chunk of code copies all the tables except orders into our dataset
+      For Each table As String In _Tables
+        ' Tables without a case here are skipped in this pass: Entities, Products, Registry and
+        ' Transactions. Entities and Products are loaded further down.
+        Select Case table
+          Case "Users"
+            FieldArray = _UserFields
+          Case "ProductGroups"
+            FieldArray = _ProductGroupsFields
+          Case "ProductPricing"
+            FieldArray = _ProductPricingFields
+          Case "ProductUPCs"
+            FieldArray = _ProductUPCsFields
+          Case "RestrictionAssignments"
+            FieldArray = _RestrictionAssignmentsFields
+          Case "RestrictionLimits"
+            FieldArray = _RestrictionLimitsFields
+          Case "RestrictionRules"
+            FieldArray = _RestrictionRulesFields
+          Case "Restrictions"
+            FieldArray = _RestrictionsFields
+          Case Else
+            FirstTable = True
+        End Select
+        If Not FirstTable Then
+          Dim whereclause As String
 
-        whereclause = ""
+          whereclause = ""
 
-        sql = "SELECT "
-        Dim fld As Field
-        For Each fld In FieldArray
-          ' "SELECT " is 7 characters long, so a comma is added only after the first field.
-          If sql.Length > 7 Then
-            sql &= ", "
-          End If
-          sql &= fld.FieldName
-          ' Tables with an IsActive column bring only active rows. Users also need a non-empty
-          ' user name or password.
-          If fld.FieldName.Equals("IsActive") Then
-            whereclause = " WHERE IsActive = 1"
-            If table.Equals("Users") Then
-              whereclause &= " AND (HandheldUserName <> '' OR HandheldPassword <> '') "
+          sql = "SELECT "
+          Dim fld As Field
+          For Each fld In FieldArray
+            ' "SELECT " is 7 characters long, so a comma is added only after the first field.
+            If sql.Length > 7 Then
+              sql &= ", "
             End If
+            sql &= fld.FieldName
+            ' Tables with an IsActive column bring only active rows. Users also need a non-empty
+            ' user name or password.
+            If fld.FieldName.Equals("IsActive") Then
+              whereclause = " WHERE IsActive = 1"
+              If table.Equals("Users") Then
+                whereclause &= " AND (HandheldUserName <> '' OR HandheldPassword <> '') "
+              End If
 
-          End If
-        Next
-        sql &= " FROM " & table & whereclause
-        Try
-          reader = RemoteDB.GetReader(sql)
-          Do While reader.Read
-            row = ds.Tables(table).NewRow
-            For Each fld In FieldArray
-              ' Every field in the array must exist as a column of the same name in the remote
-              ' table.
-              row(fld.FieldName) = reader(fld.FieldName)
-            Next
-            ds.Tables(table).Rows.Add(row)
-          Loop
-        Catch ex As Exception
-          Throw
-        Finally
-          reader.Close()
-        End Try
-      Else
-        ' FirstTable is reset so the next table in the loop is read again.
-        FirstTable = False
-      End If
-    Next
-
-    'this gets the max entity ID so we can figure out that we should only be getting money for the ones IDed >= it after sync
-    Dim Maxentity As Integer
-    Maxentity = CInt(RemoteDB.SQLScalar("SELECT max(EntityID) From Entities"))
-
-    Dim TxnsInDB As New Hashtable
-
-    ' For each entity this adds unpaid units times price, plus tax with taxrate divided by 100000.
-    ' The float cast keeps the fractional tax until the final rounding. Example: 1 unit at 333
-    ' with taxrate 7000 gives 333 + 23.31 = 356.31; divided by 100 that is 3.5631, rounded to
-    ' 3.56, and times 100 it is 356. Only rows with IsPosted = 0 count, and TxnsInDB gets one key
-    ' per EntityID.
-    Const OrderSql = "SELECT entityID, SUM(ROUND((((qtysold - qtypaidfor) * residentprice) + (cast(((qtysold - qtypaidfor) * residentprice * taxrate)  AS float) / 100000))/ 100 , 2) * 100) as Deduction FROM HandheldTransactions WHERE IsPosted = 0 GROUP BY EntityID"
-    Try
-      reader = RemoteDB.GetReader(OrderSql)
-      Do While reader.Read
-        TxnsInDB.Add(reader("EntityID"), reader("Deduction"))
-      Loop
-    Catch ex As Exception
-      Throw
-    Finally
-      reader.Close()
-    End Try
-
-    'Handle Order History
-    Dim hhtotalordervalue As Integer
-    'Fix #18019 remotedb is no longer use when it sync.
-    'Avoid creating marginal memory leaks.
-    Dim TotalOrders As Hashtable = UpdateOrderHistory(RemoteDB, New DateTime(2007, 5, 20))
-
-    'Check the DB version. Dbversion 100 is later than 99 and it has tax rate per item different from tax rate per product.
-    If RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'DBVersion'") >= 99 Then
-      ' This scale is applied to the remote Balance when each Entities row is built. It is 100
-      ' when DBVersion is 99 or more, and 1 otherwise.
-      hhtotalordervalue = 100
-    Else
-      hhtotalordervalue = 1
-    End If
-
-    ' Only entities with an active account of that number and a nonzero balance are kept locally.
-    Const EntitySql = "SELECT Distinct Entities.EntityID, Entities.Name, Entities.SSN, Entities.SSNString, " & _
-                       "Entities.Location1, Entities.Location2, Entities.Location3, " & _
-                       "Entities.Location4, Entities.Gender, Entities.PrivilegeLevel, " & _
-                       "Entities.Birthday, Accounts.EntityID, Accounts.Balance " & _
-                       "FROM Entities INNER JOIN Accounts ON Entities.EntityID = Accounts.EntityID " & _
-                       "WHERE AccountNumber = 2000 AND Balance <> 0 AND IsActive = 1"
-
-    Try
-      reader = RemoteDB.GetReader(EntitySql)
-      Do While reader.Read()
-        row = ds.Tables("Entities").NewRow
-        row("EntityID") = reader("EntityID")
-        row("Name") = reader("Name")
-        row("SSN") = reader("SSN")
-        row("SSNString") = reader("SSNString")
-        row("Location1") = reader("Location1")
-        row("Location2") = reader("Location2")
-        row("Location3") = reader("Location3")
-        row("Location4") = reader("Location4")
-        row("Birthday") = reader("Birthday")
-        row("PrivilegeLevel") = reader("PrivilegeLevel")
-        row("Gender") = reader("Gender")
-        ' The remote balance is scaled by hhtotalordervalue, and the unposted deduction from
-        ' OrderSql is subtracted without scaling. Example: Balance 12 with a scale of 100 gives
-        ' 1200, and a Deduction of 540 leaves 660 in the local row.
-        row("Balance") = (reader("Balance") * hhtotalordervalue) - TxnsInDB(reader("EntityID"))
-
-        'check it its in the order history, if it is add it to the row, if not set it to 0
-        If TotalOrders.ContainsKey(reader("EntityID")) Then
-          row("TotalOrders") = TotalOrders(reader("EntityID"))
+            End If
+          Next
+          sql &= " FROM " & table & whereclause
+          Try
+            reader = RemoteDB.GetReader(sql)
+            Do While reader.Read
+              row = ds.Tables(table).NewRow
+              For Each fld In FieldArray
+                ' Every field in the array must exist as a column of the same name in the remote
+                ' table.
+                row(fld.FieldName) = reader(fld.FieldName)
+              Next
+              ds.Tables(table).Rows.Add(row)
+            Loop
+          Catch ex As Exception
+            Throw
+          Finally
+            reader.Close()
+          End Try
         Else
-          row("TotalOrders") = CInt(0)
+          ' FirstTable is reset so the next table in the loop is read again.
+          FirstTable = False
         End If
+      Next
 
-        ds.Tables("Entities").Rows.Add(row)
-      Loop
-    Finally
-      reader.Close()
-    End Try
+      'this gets the max entity ID so we can figure out that we should only be getting money for the ones IDed >= it after sync
+      Dim Maxentity As Integer
+      Maxentity = CInt(RemoteDB.SQLScalar("SELECT max(EntityID) From Entities"))
 
-    Const SiteCodeSQL = "SELECT Code FROM Sites WHERE SiteID = "
-    'use the SQL password as the local variable password below for access to sites database
-    Dim SitesDB As RemoteDatabase = GetSitesDB()
-    ' The connection GetSitesDB opened is closed right after this single lookup.
-    Dim Sitecode As String = CStr(SitesDB.SQLScalar(SiteCodeSQL & Options.LockdownDB))
-    SitesDB.CloseConnection()
+      Dim TxnsInDB As New Hashtable
 
-    Dim onsiteTaxRate As Integer
-    Dim onsitePriceList As Integer
-    ' With an empty site code the Products table stays empty, and UpdateTables then clears every
-    ' local product.
-    If Sitecode.Length > 0 Then
-      ' Single quotes in the site code are doubled so the SQL literal stays intact.
-      onsiteTaxRate = CInt(RemoteDB.SQLScalar("SELECT TaxRate FROM CustomerDetails WHERE Code = '" & Sitecode.Trim.Replace("'", "''") & "'"))
-      onsitePriceList = CInt(RemoteDB.SQLScalar("SELECT PriceListID FROM CustomerDetails WHERE Code = '" & Sitecode.Trim.Replace("'", "''") & "'"))
-      'updates options to make sure we know what the onsite pricelist is for deciding to delete old txns at sync
-      Options.OnsitePriceList = onsitePriceList
+      ' For each entity this adds unpaid units times price, plus tax with taxrate divided by 100000.
+      ' The float cast keeps the fractional tax until the final rounding. Example: 1 unit at 333
+      ' with taxrate 7000 gives 333 + 23.31 = 356.31; divided by 100 that is 3.5631, rounded to
+      ' 3.56, and times 100 it is 356. Only rows with IsPosted = 0 count, and TxnsInDB gets one key
+      ' per EntityID.
+      Const OrderSql = "SELECT entityID, SUM(ROUND((((qtysold - qtypaidfor) * residentprice) + (cast(((qtysold - qtypaidfor) * residentprice * taxrate)  AS float) / 100000))/ 100 , 2) * 100) as Deduction FROM HandheldTransactions WHERE IsPosted = 0 GROUP BY EntityID"
+      Try
+        reader = RemoteDB.GetReader(OrderSql)
+        Do While reader.Read
+          TxnsInDB.Add(reader("EntityID"), reader("Deduction"))
+        Loop
+      Catch ex As Exception
+        Throw
+      Finally
+        reader.Close()
+      End Try
 
-      Const ProductSql = "SELECT Products.OrderCode, Products.ProductID, Products.GroupID, Products.TinyDescription, " & _
-                "ProductPricing.IsActive, ProductPricing.ResidentPrice, ProductPricing.TaxRate, ProductPricing.IsTaxable " & _
-                "FROM Products " & _
-                "INNER JOIN ProductPricing " & _
-                "ON Products.ProductID = ProductPricing.ProductID " & _
-                "WHERE ProductPricing.PriceListID = "
+      'Handle Order History
+      Dim hhtotalordervalue As Integer
+      'Fix #18019 remotedb is no longer use when it sync.
+      'Avoid creating marginal memory leaks.
+      Dim TotalOrders As Hashtable = UpdateOrderHistory(RemoteDB, New DateTime(2007, 5, 20))
+
+      'Check the DB version. Dbversion 100 is later than 99 and it has tax rate per item different from tax rate per product.
+      If RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'DBVersion'") >= 99 Then
+        ' This scale is applied to the remote Balance when each Entities row is built. It is 100
+        ' when DBVersion is 99 or more, and 1 otherwise.
+        hhtotalordervalue = 100
+      Else
+        hhtotalordervalue = 1
+      End If
+
+      ' Only entities with an active account of that number and a nonzero balance are kept locally.
+      Const EntitySql = "SELECT Distinct Entities.EntityID, Entities.Name, Entities.SSN, Entities.SSNString, " & _
+                         "Entities.Location1, Entities.Location2, Entities.Location3, " & _
+                         "Entities.Location4, Entities.Gender, Entities.PrivilegeLevel, " & _
+                         "Entities.Birthday, Accounts.EntityID, Accounts.Balance " & _
+                         "FROM Entities INNER JOIN Accounts ON Entities.EntityID = Accounts.EntityID " & _
+                         "WHERE AccountNumber = 2000 AND Balance <> 0 AND IsActive = 1"
 
       Try
-        reader = RemoteDB.GetReader(ProductSql & onsitePriceList)
-        Do While reader.Read
-          row = ds.Tables("Products").NewRow
-          row("ProductID") = reader("ProductID")
-          row("OrderCode") = reader("OrderCode")
-          ' Every product takes the site's tax rate from CustomerDetails, not the rate stored in
-          ' ProductPricing.
-          row("TaxRate") = onsiteTaxRate
-          ' IsActive comes from the price-list row, so a product can be active on one price list
-          ' and not on another.
-          row("IsActive") = reader("IsActive")
-          row("GroupID") = reader("GroupID")
-          row("TinyDescription") = reader("TinyDescription")
-          ds.Tables("Products").Rows.Add(row)
+        reader = RemoteDB.GetReader(EntitySql)
+        Do While reader.Read()
+          row = ds.Tables("Entities").NewRow
+          row("EntityID") = reader("EntityID")
+          row("Name") = reader("Name")
+          row("SSN") = reader("SSN")
+          row("SSNString") = reader("SSNString")
+          row("Location1") = reader("Location1")
+          row("Location2") = reader("Location2")
+          row("Location3") = reader("Location3")
+          row("Location4") = reader("Location4")
+          row("Birthday") = reader("Birthday")
+          row("PrivilegeLevel") = reader("PrivilegeLevel")
+          row("Gender") = reader("Gender")
+          ' The remote balance is scaled by hhtotalordervalue, and the unposted deduction from
+          ' OrderSql is subtracted without scaling. Example: Balance 12 with a scale of 100 gives
+          ' 1200, and a Deduction of 540 leaves 660 in the local row.
+          row("Balance") = (reader("Balance") * hhtotalordervalue) - TxnsInDB(reader("EntityID"))
+
+          'check it its in the order history, if it is add it to the row, if not set it to 0
+          If TotalOrders.ContainsKey(reader("EntityID")) Then
+            row("TotalOrders") = TotalOrders(reader("EntityID"))
+          Else
+            row("TotalOrders") = CInt(0)
+          End If
+
+          ds.Tables("Entities").Rows.Add(row)
         Loop
       Finally
         reader.Close()
       End Try
 
-    End If
+      Const SiteCodeSQL = "SELECT Code FROM Sites WHERE SiteID = "
+      'use the SQL password as the local variable password below for access to sites database
+      Dim SitesDB As RemoteDatabase = GetSitesDB()
+      ' The connection GetSitesDB opened is closed right after this single lookup.
+      Dim Sitecode As String = CStr(SitesDB.SQLScalar(SiteCodeSQL & Options.LockdownDB))
+      SitesDB.CloseConnection()
 
-    UpdateTables(ds)
+      Dim onsiteTaxRate As Integer
+      Dim onsitePriceList As Integer
+      ' With an empty site code the Products table stays empty, and UpdateTables then clears every
+      ' local product.
+      If Sitecode.Length > 0 Then
+        ' Single quotes in the site code are doubled so the SQL literal stays intact.
+        onsiteTaxRate = CInt(RemoteDB.SQLScalar("SELECT TaxRate FROM CustomerDetails WHERE Code = '" & Sitecode.Trim.Replace("'", "''") & "'"))
+        onsitePriceList = CInt(RemoteDB.SQLScalar("SELECT PriceListID FROM CustomerDetails WHERE Code = '" & Sitecode.Trim.Replace("'", "''") & "'"))
+        'updates options to make sure we know what the onsite pricelist is for deciding to delete old txns at sync
+        Options.OnsitePriceList = onsitePriceList
 
-    Options.RemoveBarcode = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'HHRemoveBarcode'")).Trim
-    Options.FinalizeBarcode = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'HHCompleteBarcode'")).Trim
-    Options.PrintBarcode = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'HHPrintBarcode'")).Trim
-    Options.OrderCancelBarcode = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'HHCancelBarcode'")).Trim
-    Options.ReceiptSignature = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'ReceiptComSigLine'")).Trim
-    Options.ReceiptMessage = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'RcptAuthState'")).Trim
-    Dim returnedSpendingLimit As String
-    returnedSpendingLimit = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'MaxPurchaseAmount'")).Trim
-    ' A blank registry value leaves the current option unchanged.
-    If returnedSpendingLimit.Length > 0 Then Options.SpendingLimit = CInt(returnedSpendingLimit)
-    Dim returnedNCB As String
-    returnedNCB = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'NonCommissaryBalance'")).Trim
-    If returnedNCB.Length > 0 Then Options.NonCommissaryBalance = CInt(returnedNCB)
-    RemoteDB.CloseConnection()
+        Const ProductSql = "SELECT Products.OrderCode, Products.ProductID, Products.GroupID, Products.TinyDescription, " & _
+                  "ProductPricing.IsActive, ProductPricing.ResidentPrice, ProductPricing.TaxRate, ProductPricing.IsTaxable " & _
+                  "FROM Products " & _
+                  "INNER JOIN ProductPricing " & _
+                  "ON Products.ProductID = ProductPricing.ProductID " & _
+                  "WHERE ProductPricing.PriceListID = "
+
+        Try
+          reader = RemoteDB.GetReader(ProductSql & onsitePriceList)
+          Do While reader.Read
+            row = ds.Tables("Products").NewRow
+            row("ProductID") = reader("ProductID")
+            row("OrderCode") = reader("OrderCode")
+            ' Every product takes the site's tax rate from CustomerDetails, not the rate stored in
+            ' ProductPricing.
+            row("TaxRate") = onsiteTaxRate
+            ' IsActive comes from the price-list row, so a product can be active on one price list
+            ' and not on another.
+            row("IsActive") = reader("IsActive")
+            row("GroupID") = reader("GroupID")
+            row("TinyDescription") = reader("TinyDescription")
+            ds.Tables("Products").Rows.Add(row)
+          Loop
+        Finally
+          reader.Close()
+        End Try
+
+      End If
+
+      UpdateTables(ds)
+
+      Options.RemoveBarcode = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'HHRemoveBarcode'")).Trim
+      Options.FinalizeBarcode = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'HHCompleteBarcode'")).Trim
+      Options.PrintBarcode = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'HHPrintBarcode'")).Trim
+      Options.OrderCancelBarcode = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'HHCancelBarcode'")).Trim
+      Options.ReceiptSignature = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'ReceiptComSigLine'")).Trim
+      Options.ReceiptMessage = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'RcptAuthState'")).Trim
+      Dim returnedSpendingLimit As String
+      returnedSpendingLimit = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'MaxPurchaseAmount'")).Trim
+      ' A blank registry value leaves the current option unchanged.
+      If returnedSpendingLimit.Length > 0 Then Options.SpendingLimit = CInt(returnedSpendingLimit)
+      Dim returnedNCB As String
+      returnedNCB = CStr(RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'NonCommissaryBalance'")).Trim
+      If returnedNCB.Length > 0 Then Options.NonCommissaryBalance = CInt(returnedNCB)
+    Finally
+      RemoteDB.CloseConnection()
+    End Try
     ' LastSync is saved only after every step above has completed without an exception.
     Reg.SaveSettingDB("LastSync", CStr(DateTime.Now), 0, 0, 0, True, True, Me, True, "")
   End Sub
@@ -1244,13 +1251,13 @@ Public Class Database
         MessageBox.Show("Compaction Complete")
       End If
     Finally
-      sqlEng.Dispose()
+      If sqlEng IsNot Nothing Then sqlEng.Dispose()
     End Try
   End Sub
 
   ''' <summary>''' Backs up the local database to a file on the solid state flash '''</summary>
   Public Function Backup() As Boolean
-    ' The file is copied while the connection is closed, and both branches reopen it before
+    ' The file is copied while the connection is closed, and every path reopens it before
     ' returning.
     CloseConnection()
     Try
@@ -1266,6 +1273,7 @@ Public Class Database
       End If
     Catch ex As Exception
       ' The underlying message is kept, but the exception type is not.
+      OpenConnection()
       Throw New Exception("Database Backup Failed: " & ex.Message)
     End Try
 
@@ -1520,7 +1528,7 @@ Public Class Database
       ' Rows changed above are written back through the Transactions UpdateCommand.
       _daTransactions.Update(ds)
     Finally
-
+      RemoteDB.CloseConnection()
     End Try
   End Sub
 End Class

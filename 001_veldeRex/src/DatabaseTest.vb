@@ -191,7 +191,7 @@ Public Class DatabaseTest
         Dim Adapter As IDbDataAdapter
 
         'construct a key that will identify this specific command
-        sCommand = UCase(Trim(SelectCommand))
+        sCommand = Trim(SelectCommand)
 
         'if Cache contains such a one, return that
         If _DataAdapterCache.Contains(sCommand) Then
@@ -201,7 +201,6 @@ Public Class DatabaseTest
         'hasn't been built yet, build it and cache it
         Select Case _Provider
             Case DataProviderType.SQLSERVER
-                ' The adapter keeps the caller's text, not the upper-cased key.
                 Adapter = New SqlDataAdapter(SelectCommand, CType(Connection, SqlConnection))
             Case Else
                 Throw New Exception("Invalid Provider Type")
@@ -358,8 +357,11 @@ Public Class DatabaseTest
         Cmd.CommandType = CommandType.Text
         Cmd.CommandText = SQLStatement
 
-        SQLNonQuery = Cmd.ExecuteNonQuery()
-        CloseConnection()
+        Try
+            SQLNonQuery = Cmd.ExecuteNonQuery()
+        Finally
+            CloseConnection()
+        End Try
     End Function
 
     'Execute a basic SQL statement with the 10,000 timeout 
@@ -372,9 +374,11 @@ Public Class DatabaseTest
         Cmd.CommandText = SQLStatement
         ' CommandTimeout is in seconds. 10000 s is about 2 hours 47 minutes.
         Cmd.CommandTimeout = 10000
-        SQLNonQueryNoTimeout = Cmd.ExecuteNonQuery()
-
-        CloseConnection()
+        Try
+            SQLNonQueryNoTimeout = Cmd.ExecuteNonQuery()
+        Finally
+            CloseConnection()
+        End Try
 
     End Function
 
@@ -385,9 +389,11 @@ Public Class DatabaseTest
         Cmd = Me.GetCommand
         Cmd.CommandType = CommandType.Text
         Cmd.CommandText = SQLStatement
-        SQLScalar = Cmd.ExecuteScalar()
-
-        CloseConnection()
+        Try
+            SQLScalar = Cmd.ExecuteScalar()
+        Finally
+            CloseConnection()
+        End Try
 
     End Function
 #Region "Search Functions"

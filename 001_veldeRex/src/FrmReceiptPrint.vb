@@ -80,8 +80,9 @@ Public Class frmReceiptPrint
     End Sub
 
     Private Sub frmReceiptPrint_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        ' Unhooking stops scans from reaching this form after it closes.
+        ' Unhooking and disabling stop scans from reaching this form after it closes.
         RemoveHandler _Scanner.ScanCompleteEvent, AddressOf Scanner_ScanComplete
+        _Scanner.Enabled = False
         timRelocate.Enabled = False
     End Sub
 

@@ -159,6 +159,7 @@ Public Class Order
                         _UnsyncedOrdersTotal += LineTotal
                     End If
                 End While
+                Reader.Close()
             Else
                 _PrintBalance = False
                 _CustomerBalance = 99999999
@@ -222,6 +223,7 @@ Public Class Order
                                 Exit For
                             End If
                         Next
+                        If _PriceListID <> -1 Then Exit For
                     End If
                     ' Must stay the last step of the loop so i keeps in step with dr.
                     i += 1
@@ -311,12 +313,12 @@ Public Class Order
         End If
 
         ' On low balance the units accepted from this scan are taken back off the line, and a
-        ' one-unit line is dropped entirely.
+        ' line with no other units is dropped entirely.
         If CheckBalance() Then
             Msg = OrderMessage.Success
         Else
             OrderItem = CType(OrderHash(OrderItem.Product.Upc), OrderLineItem)
-            If OrderItem.qty > 1 Then
+            If OrderItem.qty > qty Then
                 OrderItem.qty -= qty
 
                 CalculateLineItemTotals(OrderItem)
@@ -374,9 +376,10 @@ Public Class Order
                 End If
                 Return OrderMessage.Removed
             Else
-                ' The quantity and totals are restored after a failed balance check.
+                ' The quantity, totals and line are restored after a failed balance check.
                 OrderItem.Qty += Qty
                 CalculateLineItemTotals(OrderItem)
+                AddItemToLists(OrderItem)
                 _LastAddError = "A Product Must Be Removed"
                 Return OrderMessage.ItemAddError
             End If
@@ -527,7 +530,7 @@ Public Class Order
             If LastQty Then
                 CurrentItem.Qty += 1
                 CalculateLineItemTotals(CurrentItem)
-                If CurrentItem.Total + ExistingTotal < SpendingLimit Then
+                If CurrentItem.Total + ExistingTotal <= SpendingLimit Then
                     CurrentItem.Qty -= 1
                     'this checks to make sure no more of an item can be bought and if so does it again but checks for wether the last quant was 1 off (the last equal spending limit qty)
                     CurrentItem.Qty = CInt((LastQty + CurrentItem.Qty) / 2)
@@ -558,8 +561,9 @@ Public Class Order
 
             If ProductHash.Contains(UPCCode) Then
                 Item = CType(ProductHash(UPCCode), Product)
-                ' Sets the price and tax rate on the product object held in ProductHash, so it
-                ' keeps the values of the last price list applied.
+                ' The price list's price and tax setting go on a copy, so the product held in
+                ' ProductHash keeps its own tax rate for the next order.
+                Item = New Product(Item.Name, 0, Item.Upc, Item.TaxRate, Item.ProductID)
                 Item.Price = PriceListHash(_PriceListID)(Item.ProductID).ResidentPrice
                 If Not PriceListHash(_PriceListID)(Item.ProductID).IsTaxable Then Item.TaxRate = 0
             End If
@@ -671,7 +675,7 @@ Public Class Order
                     _CustomerName = CType(Reader.Item("Name"), String)
                     _CustomerID = CType(Reader.Item("EntityID"), Integer)
                     _CustomerSSN = CType(Reader.Item("SSNString"), String)
-                    _DateFinalized = CDate(Reader.Item("DateFinalized"))
+                    If Not IsDBNull(Reader.Item("DateFinalized")) Then _DateFinalized = CDate(Reader.Item("DateFinalized"))
 
                 End While
                 Msg = OrderMessage.OldOrderLoaded
@@ -704,6 +708,7 @@ Public Class Order
 
             ' The in-memory order is cleared only after both deletes have committed.
             OrderHash.Clear()
+            ScanOrderArray.Clear()
             Msg = OrderMessage.OrderCancelled
         Catch ex As Exception
             Db.RollbackTransaction()
@@ -768,8 +773,9 @@ Public Class Order
         Tax = Tax / 100
         SubTotal = SubTotal / 100
         Total = Total / 100
-        ' Example: 825 becomes 0.0825.
-        TaxRate = TaxRate / 10000
+        ' The rate is held in thousandths of a percent, as CalculateTax takes it. Example: 7000
+        ' becomes 0.07.
+        TaxRate = TaxRate / 100000
 
         'Dont print the balance when loading a finalized order.
         If _PrintBalance Then

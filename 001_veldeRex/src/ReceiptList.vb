@@ -50,11 +50,10 @@ Public Class ReceiptList
                                                       dataset.Item("TaxRate"), _
                                                       dataset.Item("DateFinalized"))
                 End If
-                ' Reading continues only while IsAdmin is true. Otherwise only the first row is
-                ' grouped.
                 lastReceiptNum = receiptNum
-            Loop While dataset.Read And IsAdmin
+            Loop While dataset.Read
         End If
+        dataset.Close()
     End Sub
 
 

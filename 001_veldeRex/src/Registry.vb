@@ -24,15 +24,18 @@ Public Class Registry
         ' row and a specific row have the same Name, whichever is read last stays cached.
         Dim Reader As SqlCeDataReader = Database.GetReader("SELECT Name, Value FROM Registry WHERE SiteID = " & iSiteID.ToString & _
                                                            " AND (StationID = 0 OR StationID = " & iStationID.ToString & ") AND (UserID = 0 OR UserID = " & iUserID.ToString & ") AND CacheItem = 1")
-        Do While Reader.Read
-            ' Names and values are trimmed, so cache lookups must use trimmed names.
-            If dctRegistryCache.ContainsKey(Trim(Reader.Item("Name"))) Then
-                dctRegistryCache(Trim(Reader.Item("Name"))) = Trim(Reader.Item("Value"))
-            Else
-                dctRegistryCache.Add(Trim(Reader.Item("Name")), Trim(Reader.Item("Value")))
-            End If
-        Loop
-        Reader.Close()
+        Try
+            Do While Reader.Read
+                ' Names and values are trimmed, so cache lookups must use trimmed names.
+                If dctRegistryCache.ContainsKey(Trim(Reader.Item("Name"))) Then
+                    dctRegistryCache(Trim(Reader.Item("Name"))) = Trim(Reader.Item("Value"))
+                Else
+                    dctRegistryCache.Add(Trim(Reader.Item("Name")), Trim(Reader.Item("Value")))
+                End If
+            Loop
+        Finally
+            Reader.Close()
+        End Try
 
     End Sub
 
@@ -95,7 +98,7 @@ Public Class Registry
 
 
         Try
-            iCount = CInt(Database.SQLScalar("SELECT COUNT(Name) FROM Registry WHERE (StationID = 0 OR StationID = " & lStation.ToString & ") AND (UserID = 0 OR UserID = " & lUser.ToString & ") AND Name = '" & Replace(Trim(sName), "'", "''") & "' "))
+            iCount = CInt(Database.SQLScalar("SELECT COUNT(Name) FROM Registry WHERE StationID = " & lStation.ToString & " AND UserID = " & lUser.ToString & " AND Name = '" & Replace(Trim(sName), "'", "''") & "' "))
 
             If iCount < 1 Then
                 'If no record, insert row to db
@@ -115,17 +118,18 @@ Public Class Registry
                 sQuery.Append(" AND UserID = ")
                 sQuery.Append(lUser.ToString)
                 sQuery.Append(" AND Name = '")
-                sQuery.Append(Replace(sName, "'", "''"))
+                sQuery.Append(Replace(Trim(sName), "'", "''"))
                 sQuery.Append("'")
                 ' A non-empty sPriorValue makes the update apply only while the stored value still
-                ' equals it. An empty string adds no condition.
+                ' equals it. An empty string adds no condition. An update that changes no row
+                ' leaves the cache as it is.
                 If sPriorValue.Length > 0 Then
                     sQuery.Append(" AND Value = '")
                     sQuery.Append(Replace(sPriorValue, "'", "''"))
                     sQuery.Append("'")
                 End If
 
-                Database.SqlNonQuery(sQuery.ToString)
+                If Database.SqlNonQuery(sQuery.ToString) = 0 Then Cache = False
 
                 sQuery = Nothing
 
@@ -163,7 +167,7 @@ Public Class Registry
 
         Try
 
-            sQuery = "DELETE FROM Registry WHERE StationID = " & lStation.ToString & " AND UserID = " & lUser.ToString & " AND Name = '" & Replace(sName, "'", "''") & "'"
+            sQuery = "DELETE FROM Registry WHERE StationID = " & lStation.ToString & " AND UserID = " & lUser.ToString & " AND Name = '" & Replace(Trim(sName), "'", "''") & "'"
             If sPriorValue.Length > 0 Then
                 sQuery = sQuery & " AND Value = '" & Replace(sPriorValue, "'", "''") & "'"
             End If

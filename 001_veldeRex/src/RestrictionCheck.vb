@@ -130,8 +130,9 @@ Public Class RestrictionCheck
         Dim TotalBeforeTax As Integer
         Dim PotentialTotal As Integer
         ' Totals the units and amounts already in the order, either across all lines or only
-        ' across lines in this product's group.
+        ' across lines in this product's group, or only this product's own lines.
         For Each olI As OrderLineItem In _CurrentOrder.Values
+            If LimitedProductsOnly AndAlso olI.Product.ProductID <> _Product.ProductID Then Continue For
             If ProcessAllGroups = False Then
                 If Db.SQLScalar("SELECT GroupID FROM Products WHERE ProductID = " & olI.Product.ProductID) = _ProductGroupID Then
                     TotalQuantity += olI.Qty

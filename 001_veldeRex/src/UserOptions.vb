@@ -323,7 +323,7 @@ Public Class UserOptions
         End Get
         Set(ByVal Value As String)
             Reg.SaveSettingDB("RcptAuthState", Value, 0, 0, 0, True, True, Db, True, "")
-            BackupReg.SaveSettingDB("RcptAuthState", Value, 0, 0, 0, True, True, Db, True, "")
+            BackupReg.SaveSettingDB("RcptAuthState", Value, 0, 0, 0, True, True, TxnBackupDb, True, "")
         End Set
     End Property
     Public Property ReceiptSignature() As Boolean
@@ -334,7 +334,7 @@ Public Class UserOptions
         End Get
         Set(ByVal Value As Boolean)
             Reg.SaveSettingDB("ReceiptComSigLine", CStr(Value), 0, 0, 0, True, True, Db, True, "")
-            BackupReg.SaveSettingDB("ReceiptComSigLine", CStr(Value), 0, 0, 0, True, True, Db, True, "")
+            BackupReg.SaveSettingDB("ReceiptComSigLine", CStr(Value), 0, 0, 0, True, True, TxnBackupDb, True, "")
         End Set
     End Property
 End Class

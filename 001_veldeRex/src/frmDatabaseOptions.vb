@@ -102,11 +102,11 @@ Public Class frmDatabaseOptions
                     ' lost.
                     Sync.SynchronizeTransactions()
                     If MessageBox.Show("Changing databases will require clearing the transaction history and a sync to the new database", "Confirm", MessageBoxButtons.YesNoCancel, MessageBoxIcon.None, MessageBoxDefaultButton.Button2) = 6 Then
-                        strSQL = "DELETE FROM Transactions WHERE TransactionID > 0"
-                        Globals.Db.SqlNonQuery(strSQL)
                         Name = CStr(cmbDatabases.SelectedItem).Trim
                         Globals.Options.LockdownDBName = Name.Trim
                         Globals.Options.LockdownDB = _Servers(CStr(cmbDatabases.SelectedItem).Trim)
+                        strSQL = "DELETE FROM Transactions WHERE TransactionID > 0"
+                        Globals.Db.SqlNonQuery(strSQL)
                         ' This runs after the new lockdown options are stored. If it throws,
                         ' DatabaseSaved is not raised and the form stays open.
                         Sync.Synchronize()

@@ -47,7 +47,7 @@ Public Class frmLogin
         Catch ex As Exception
             Throw
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
         End Try
 
         If OK Then
@@ -92,7 +92,7 @@ Public Class frmLogin
                 Me.chkSync.CheckState = CheckState.Unchecked
             End If
         Catch ex As Exception
-            MessageBox.Show(CStr(iStatus))
+            MessageBox.Show(ex.Message)
         Finally
         End Try
     End Sub
@@ -134,7 +134,8 @@ Public Class frmLogin
     End Sub
 
     Private Sub _Synchronizer_SyncComplete(ByVal Message As String) Handles _Synchronizer.SyncComplete
-        Me.Close()
+        ' A sync before the login leaves the screen open until the user is known.
+        If Globals.UserID > 0 Then Me.Close()
     End Sub
 
     Private Sub _Synchronizer_SyncFailed(ByVal Message As String) Handles _Synchronizer.SyncFailed

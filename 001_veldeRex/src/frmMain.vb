@@ -289,7 +289,7 @@ Public Class frmMain
 
         Catch ex As Exception
             If TypeOf (ex.GetBaseException) Is SqlCeException Then
-                MessageBox.Show("Sync Failed. " & CType(ex, SqlCeException).Errors(0).ToString(), "", _
+                MessageBox.Show("Sync Failed. " & CType(ex.GetBaseException, SqlCeException).Errors(0).ToString(), "", _
                                         MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
             Else
                 MessageBox.Show("Sync Failed. " & ex.Message, "", _

@@ -51,26 +51,22 @@ Public Class frmMoreConfig
         Options.SuggestSync = chkSuggest.Checked
         Dim goodToGo As Boolean = False
         ' IsNumeric also accepts signed or decimal text such as "-2" or "1.5"; no range is checked
-        ' here.
+        ' here. A time is stored only while its box is ticked.
         If IsNumeric(txtSuggest.Text.Trim) Then
-            If chkSuggest.Checked Then
-                Options.SuggestSyncTime = txtSuggest.Text.Trim
-                If IsNumeric(txtRequire.Text.Trim) Then
-                    If chkRequire.Checked Then
-                        Options.RequireSyncTime = txtRequire.Text
-                        If IsNumeric(txtOldTransactions.Text) Then
-                            Options.TransactionKeepThreshold = txtOldTransactions.Text
-                            goodToGo = True
-                        Else
-                            MessageBox.Show("Transaction keep time must be a number", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1)
-                        End If
-                    End If
+            If chkSuggest.Checked Then Options.SuggestSyncTime = txtSuggest.Text.Trim
+            If IsNumeric(txtRequire.Text.Trim) Then
+                If chkRequire.Checked Then Options.RequireSyncTime = txtRequire.Text
+                If IsNumeric(txtOldTransactions.Text) Then
+                    Options.TransactionKeepThreshold = txtOldTransactions.Text
+                    goodToGo = True
                 Else
-                    MessageBox.Show("Require Time must be a number", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1)
+                    MessageBox.Show("Transaction keep time must be a number", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1)
                 End If
             Else
-                MessageBox.Show("Suggest Time must be a number", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1)
+                MessageBox.Show("Require Time must be a number", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1)
             End If
+        Else
+            MessageBox.Show("Suggest Time must be a number", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1)
         End If
         ' Only goodToGo closes the form; every other path leaves it open with the entered text
         ' still shown.

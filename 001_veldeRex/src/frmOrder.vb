@@ -38,6 +38,11 @@ Public Class frmOrder
 
     Private _Finalized As Boolean = False
     Private _Qty As Integer = 0
+    ''' <summary>
+    ''' The ticks of the fading message shown, and the beep its first tick plays.
+    ''' </summary>
+    Private _InfoPanelTicks As Integer = 0
+    Private _FadeBeep As Beeps
 
     Private WithEvents _Order As Order
 
@@ -304,7 +309,7 @@ Public Class frmOrder
 
         Catch ex As Exception
             If TypeOf ex.GetBaseException Is System.Data.SqlServerCe.SqlCeException Then
-                System.Windows.Forms.MessageBox.Show("ERROR.  " & CType(ex, System.Data.SqlServerCe.SqlCeException).Errors(0).ToString, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation, System.Windows.Forms.MessageBoxDefaultButton.Button1)
+                System.Windows.Forms.MessageBox.Show("ERROR.  " & CType(ex.GetBaseException, System.Data.SqlServerCe.SqlCeException).Errors(0).ToString, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation, System.Windows.Forms.MessageBoxDefaultButton.Button1)
             Else
                 System.Windows.Forms.MessageBox.Show("ERROR.  " & ex.Message, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation, System.Windows.Forms.MessageBoxDefaultButton.Button1)
             End If
@@ -378,20 +383,21 @@ Public Class frmOrder
 
     Private Sub timInfoPanel_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timInfoPanel.Tick
 
-        Static State As Integer = 0
         Dim panelMutex As New System.Threading.Mutex
 
-        ' Beeps on the first tick and hides the panel on the 32nd. State is then reset to 0 for
-        ' the next message.
-        State += 1
+        ' Beeps on the first tick and hides the panel on the 32nd. The count is then reset to 0
+        ' for the next message.
+        _InfoPanelTicks += 1
 
-        If State = 1 Then
-            Globals.BadBeep()
+        If _InfoPanelTicks = 1 Then
+            If _FadeBeep = Beeps.BadBeep Then Globals.BadBeep()
+            If _FadeBeep = Beeps.DoubleBeep Then Globals.DoubleBeep()
+            If _FadeBeep = Beeps.GoodBeep Then Globals.GoodBeep()
         Else
-            If State < 32 Then Exit Sub
+            If _InfoPanelTicks < 32 Then Exit Sub
             timInfoPanel.Enabled = False
             Me.Panel1.Hide()
-            State = Nothing
+            _InfoPanelTicks = 0
         End If
 
     End Sub
@@ -412,6 +418,7 @@ Public Class frmOrder
                 If Beep = Beeps.DoubleBeep Then Globals.DoubleBeep()
                 If Beep = Beeps.GoodBeep Then Globals.GoodBeep()
             Else
+                _FadeBeep = Beep
                 timInfoPanel.Enabled = True
             End If
         Else
@@ -584,8 +591,9 @@ Public Class frmOrder
 
     Private Sub RemoveModeEntered()
         ' Stops any fading message from hiding the "Remove Mode" panel that is shown right after
-        ' this event.
+        ' this event; the next one counts its ticks from the start.
         timInfoPanel.Enabled = False
+        _InfoPanelTicks = 0
 
     End Sub
 

@@ -93,6 +93,7 @@ Public Class printer
         txtName.Text = cmbPrinter.SelectedItem
         txtPort.Text = Options.GetPrinterPortByName(CStr(cmbPrinter.SelectedItem))
         frm.Hide()
+        frm.Dispose()
 
     End Sub
 

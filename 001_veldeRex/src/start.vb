@@ -51,8 +51,11 @@ Module start
                 Else
                     Dim Reader As StreamReader
                     Reader = New IO.StreamReader("\Flash Disk\config.ini")
-                    SQLPwd = Encryption.Decrypt(Reader.ReadLine, "ENCRYPTION_KEY_PLACEHOLDER")
-                    Reader.Close()
+                    Try
+                        SQLPwd = Encryption.Decrypt(Reader.ReadLine, "ENCRYPTION_KEY_PLACEHOLDER")
+                    Finally
+                        Reader.Close()
+                    End Try
                 End If
 
                 'Load Global variables from the local DB files
@@ -142,8 +145,8 @@ Module start
 
                 ' The error kind is judged by the innermost exception.
                 If TypeOf ex.GetBaseException Is System.Data.SqlServerCe.SqlCeException Then
-                    If CType(ex, System.Data.SqlServerCe.SqlCeException).NativeError = 25017 _
-                        Or CType(ex, System.Data.SqlServerCe.SqlCeException).NativeError = 28550 Then
+                    If CType(ex.GetBaseException, System.Data.SqlServerCe.SqlCeException).NativeError = 25017 _
+                        Or CType(ex.GetBaseException, System.Data.SqlServerCe.SqlCeException).NativeError = 28550 Then
                         ' Only these two native errors trigger a restore; any other SQL CE error
                         ' is just reported.
                         MessageBox.Show("Corrupt Database.  Attempting to restore Transactions from backup")
@@ -154,10 +157,10 @@ Module start
                             MessageBox.Show("Transaction Restore Failed. Message: " & exc.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
                         End Try
                     Else
-                        Database.ShowErrors(CType(ex, System.Data.SqlServerCe.SqlCeException))
+                        Database.ShowErrors(CType(ex.GetBaseException, System.Data.SqlServerCe.SqlCeException))
                     End If
                 ElseIf TypeOf ex.GetBaseException Is System.Data.SqlClient.SqlException Then
-                    MessageBox.Show("Error connecting to Lockdown." & vbCrLf & CType(ex, System.Data.SqlClient.SqlException).Errors(0).ToString())
+                    MessageBox.Show("Error connecting to Lockdown." & vbCrLf & CType(ex.GetBaseException, System.Data.SqlClient.SqlException).Errors(0).ToString())
                 Else
                     MessageBox.Show("System Error" & vbCrLf & ex.GetBaseException.Message)
                 End If

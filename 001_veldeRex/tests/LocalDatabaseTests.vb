@@ -26,9 +26,12 @@ Public Class LocalDatabaseTests
         Assert.Equal("site", Reg.GetSettingDB("TestSiteWide", "none", Db, False))
         Assert.Equal("user 7", New Registry(Db, 0, 0, 7).GetSettingDB("TestUserOnly", "none", Db, False))
         Assert.Equal("none", Reg.GetSettingDB("TestUserOnly", "none", Db, False))
+        Reg.SaveSettingDB("TestSiteWide", "user 7's", 0, 0, 7, True, False, Db, False)
+        Assert.Equal("user 7's", Db.SQLScalar("SELECT Value FROM Registry WHERE UserID = 7 AND Name = 'TestSiteWide'"))
 
-        Reg.SaveSettingDBSafe("TestSiteWide", "changed", "not the stored value", Db, False)
+        Reg.SaveSettingDBSafe("TestSiteWide", "changed", "not the stored value", Db, True)
         Assert.Equal("site", Reg.GetSettingDBSafe("TestSiteWide", "", Db))
+        Assert.Equal("site", Reg.GetSettingDB("TestSiteWide", "", Db))
         Reg.SaveSettingDBSafe("TestSiteWide", "changed", "site", Db, False)
         Assert.Equal("changed", Reg.GetSettingDBSafe("TestSiteWide", "", Db))
     End Sub
@@ -53,6 +56,16 @@ Public Class LocalDatabaseTests
             Assert.False(r.Read())
             r.Close()
         Next
+
+        ' An order left open, its rows not yet stamped, is loaded back.
+        Db.SqlNonQuery("INSERT INTO Transactions (TransactionID, UserID, ProductID, EntityID, Qty, ResidentPrice, TaxRate, IsSynced, ReceiptNumber) VALUES (9100, 1, 1, 1, 2, 150, 7000, 0, 900)")
+        Try
+            Dim reopened As New Order(Resident)
+            Assert.Equal(Order.OrderMessage.OldOrderLoaded, reopened.LoadNonFinalizedOrder(""))
+            Assert.Equal(2, CType(reopened.OrderHash(Soap), OrderLineItem).Qty)
+        Finally
+            Db.SqlNonQuery("DELETE FROM Transactions WHERE TransactionID = 9100")
+        End Try
     End Sub
 
     <Fact>

@@ -87,8 +87,34 @@ Public Class RuleTests
             o = New Order(Newcomer())
             Assert.Equal(Order.OrderMessage.Success, o.ScanItem(Soap, 2))
             Assert.Equal(198, CType(o.OrderHash(Soap), OrderLineItem).Total)
+
+            ' The next order, on the site's price list, taxes the product again.
+            dsRestrictions.Clear()
+            o = New Order(Newcomer())
+            Assert.Equal(Order.OrderMessage.Success, o.ScanItem(Soap, 2))
+            Assert.Equal(321, CType(o.OrderHash(Soap), OrderLineItem).Total)
+
+            ' Of two restrictions assigned to the resident, the first with a price list prices the order.
+            Db.SqlNonQuery("INSERT INTO ProductPricing VALUES (91, 8, 1, 88, 0, 0)")
+            LoadPricing()
+            For Each r As Integer() In {New Integer() {60, 8}, New Integer() {61, 9}}
+                dsRestrictions.Tables("Restrictions").Rows.Add(r(0), "Assigned", True, False, False, False, True, 0, 0, r(1))
+                dsRestrictions.Tables("RestrictionAssignments").Rows.Add(r(0), r(0), 3)
+            Next
+            o = New Order(Newcomer())
+            o.ScanItem(Soap, 2)
+            Assert.Equal(176, CType(o.OrderHash(Soap), OrderLineItem).Total)
+
+            ' A limit on the total of the limited product leaves the rest of its group out.
+            dsRestrictions.Clear()
+            Restrict(RestrictionCheck.RestrictionLimitType.TotalLimitedProducts, 3, -1)
+            Db.SqlNonQuery("INSERT INTO Products (ProductID, GroupID, IsActive, TinyDescription) VALUES (2, 1, 1, 'COMB')")
+            o = New Order(Newcomer())
+            o.AddItem(New Product("COMB", 50, "COMB", 0, 2), 3, 2, False, False)
+            Assert.Equal(Order.OrderMessage.Success, o.ScanItem(Soap, 3))
         Finally
-            Db.SqlNonQuery("DELETE FROM ProductPricing WHERE PricingID = 90")
+            Db.SqlNonQuery("DELETE FROM ProductPricing WHERE PricingID IN (90, 91)")
+            Db.SqlNonQuery("DELETE FROM Products WHERE ProductID = 2")
             Handheld.Sync()
         End Try
     End Sub

@@ -23,6 +23,11 @@ Public Class ScreenTests
         Assert.Equal(CheckState.Unchecked, f.chkSync.CheckState)
         f.txtUsername.Text = " admin "
         f.txtPass.Text = "9999"
+        ' A sync before the login leaves the screen open for a wrong password.
+        f.chkSync.CheckState = CheckState.Checked
+        f.btnLogin.PerformClick()
+        Assert.True(f.Visible)
+        f.chkSync.CheckState = CheckState.Unchecked
         f.btnLogin.PerformClick()
         Assert.True(f.timBadUser.Enabled)
         Assert.Contains("PlaySound system Critical Stop", DeviceLog().Substring(log))
@@ -77,13 +82,15 @@ Public Class ScreenTests
         Assert.Equal(2, Db.SQLScalar("SELECT Qty FROM Transactions WHERE ReceiptNumber = " & receipt))
         Assert.Contains("Receipt Number: " & receipt, Printed())
         Assert.Contains("TOTAL NUMBER OF ITEMS SOLD = 2", Printed())
+        Assert.Contains("Tax @ 0.0700", Printed())
     End Sub
 
     <Fact>
     Public Sub ReceiptsOfAResidentAreListedAndTheChosenOneReprinted()
         Handheld.Printer()
         Dim last As Integer = SoldReceipt(4)
-        Globals.IsAdmin = True
+        ' A clerk, as an admin, gets every receipt with all its lines.
+        Globals.IsAdmin = False
         Dim list As New ReceiptList
         list.GetReceipts("1001")
         Assert.True(list.Receipts.ContainsKey(last))
@@ -136,6 +143,19 @@ Public Class ScreenTests
         Assert.Equal("34", Options.HandheldCode)
         Assert.Equal("34", BackupReg.GetSettingDB("HandheldCode", "", TxnBackupDb, False))
         Options.HandheldCode = "12"
+    End Sub
+
+    <Fact>
+    Public Sub MoreConfigSavesTheKeepDaysWhenNoSyncIsRequired()
+        Dim f As New frmMoreConfig
+        f.Show()
+        f.chkSuggest.Checked = True
+        f.chkRequire.Checked = False
+        f.txtOldTransactions.Text = "45"
+        f.btnSave.PerformClick()
+        Assert.Equal("45", Options.TransactionKeepThreshold)
+        Assert.False(f.Visible)
+        Options.RequireSync = True
     End Sub
 
     <Fact>

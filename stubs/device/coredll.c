@@ -195,6 +195,8 @@ int32_t CreateMutexW(void *attributes, int32_t owner, const char *name)
     } else {
         last_error = 0;
     }
+    /* A Declare keeps errno after the call as the caller's last Win32 error. */
+    errno = last_error;
     return 1;
 }
 

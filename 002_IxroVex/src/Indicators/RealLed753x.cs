@@ -12,7 +12,7 @@ namespace IxroVex.Indicators
         /// <summary>
         /// Device control handle for the I2C device
         /// </summary>
-        private static IntPtr _I2C = IntPtr.Zero;
+        private IntPtr _I2C = IntPtr.Zero;
         private bool _disposed;
 
         public RealLed753x(int ledNumber)
@@ -27,7 +27,7 @@ namespace IxroVex.Indicators
                 Win32.FILE_ATTRIBUTE.FILE_ATTRIBUTE_NORMAL,
                 0);
 
-            if (_I2C == IntPtr.Zero)
+            if (_I2C == IntPtr.Zero || _I2C == new IntPtr(-1))
                 Win32.ThrowException("Unable to obtain handle to Docking Station");
         }
 
@@ -97,9 +97,20 @@ namespace IxroVex.Indicators
             if (_disposed) return;
             // Lights go off while the handle is still open and before _disposed is set, since
             // SetLED throws once disposed.
-            SetLED(3, 0);
-            Win32.CloseHandle(_I2C);
-            _disposed = true;
+            try
+            {
+                SetLED(3, 0);
+            }
+            catch (Exception)
+            {
+                // The finalizer must not throw.
+                if (calledExplicitly) throw;
+            }
+            finally
+            {
+                Win32.CloseHandle(_I2C);
+                _disposed = true;
+            }
         }
 
         #endregion

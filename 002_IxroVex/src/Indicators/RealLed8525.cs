@@ -9,7 +9,7 @@ namespace IxroVex.Indicators
     internal class RealLed8525 : Hardware, IDisposable
     {
         // device handle for the I2C device
-        private static IntPtr _I2C = IntPtr.Zero;
+        private IntPtr _I2C = IntPtr.Zero;
 
         private bool _disposed;
 
@@ -23,7 +23,7 @@ namespace IxroVex.Indicators
                 Win32.CREATION_DISPOSITION.OPEN_EXISTING,
                 Win32.FILE_ATTRIBUTE.FILE_ATTRIBUTE_NORMAL,
                 0);
-            if (_I2C == IntPtr.Zero)
+            if (_I2C == IntPtr.Zero || _I2C == new IntPtr(-1))
                 Win32.ThrowException("Unable to obtain handle for LED control");
         }
 
@@ -94,9 +94,20 @@ namespace IxroVex.Indicators
             if (_disposed) return;
             // Switches the lights off before the handle closes; _disposed is set last because
             // SetLED rejects a disposed object.
-            SetLED(3, 0);
-            Win32.CloseHandle(_I2C);
-            _disposed = true;
+            try
+            {
+                SetLED(3, 0);
+            }
+            catch (Exception)
+            {
+                // The finalizer must not throw.
+                if (calledExplicitly) throw;
+            }
+            finally
+            {
+                Win32.CloseHandle(_I2C);
+                _disposed = true;
+            }
         }
 
         #endregion

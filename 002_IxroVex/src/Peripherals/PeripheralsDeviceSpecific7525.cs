@@ -50,6 +50,7 @@ namespace IxroVex.Peripherals
 		{
 			// Repeated calls, including the finalizer's, return here.
 			if (_disposed == true) return;
+			deviceSpecificReferenceCount--;
 			_disposed = true;
 		}
 
