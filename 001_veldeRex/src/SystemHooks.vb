@@ -82,9 +82,9 @@ Public Class SystemHooks
     Public Shared Function IsInstanceRunning() As Boolean
         Dim appName As String = System.Reflection.Assembly.GetExecutingAssembly.GetName.Name
         ' A named mutex that already exists still returns a handle, with ERROR_ALREADY_EXISTS as
-        ' the last error, which Declare keeps for Marshal.GetLastWin32Error. The handle is never closed, so the name stays taken while this process
-        ' runs. The name is the assembly name, so any program with that assembly name counts as an
-        ' instance.
+        ' the last error, which Declare keeps for Marshal.GetLastWin32Error. The handle is never
+        ' closed, so the name stays taken while this process runs. The name is the assembly name,
+        ' so any program with that assembly name counts as an instance.
         If CreateMutex(IntPtr.Zero, True, appName) Then
             Return (Marshal.GetLastWin32Error() = ERROR_ALREADY_EXISTS)
         Else
