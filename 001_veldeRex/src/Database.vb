@@ -1055,7 +1055,7 @@ Public Class Database
           Catch ex As Exception
             Throw
           Finally
-            reader.Close()
+            If reader IsNot Nothing Then reader.Close()
           End Try
         Else
           ' FirstTable is reset so the next table in the loop is read again.
