@@ -4,10 +4,10 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build stubs/LockdownServer/LockdownServer.csproj -c Release -v q -nologo
-for p in 001_veldeRex/src/veldeRex.vbproj 001_veldeRex/tests/veldeRex.Tests.vbproj 002_IxroVex/tests/IxroVex.Tests.csproj; do
+for p in veldeRex/src/veldeRex.vbproj veldeRex/tests/veldeRex.Tests.vbproj IxroVex/tests/IxroVex.Tests.csproj; do
   dotnet build "$p" -c Release -v q -nologo
 done
-for out in 001_veldeRex/src/bin/Release/net48 001_veldeRex/tests/bin/Release/net48 002_IxroVex/tests/bin/Release/net48; do
+for out in veldeRex/src/bin/Release/net48 veldeRex/tests/bin/Release/net48 IxroVex/tests/bin/Release/net48; do
   for lib in coredll DorrafenPinvokeSdk; do
     gcc -shared -fPIC -O2 -Wall -o "$out/lib$lib.so" "stubs/device/$lib.c"
   done

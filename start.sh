@@ -5,7 +5,7 @@
 # there is no display.
 set -euo pipefail
 cd "$(dirname "$0")"
-[ -f 001_veldeRex/src/bin/Release/net48/veldeRex.exe ] || bash build.sh
+[ -f veldeRex/src/bin/Release/net48/veldeRex.exe ] || bash build.sh
 mkdir -p run
 cd run
 [ -e COM3 ] || touch COM3
@@ -15,7 +15,7 @@ server=$!
 trap 'kill $server 2>/dev/null || true' EXIT
 sleep 2
 if [ -n "${DISPLAY:-}" ]; then
-  mono ../001_veldeRex/src/bin/Release/net48/veldeRex.exe
+  mono ../veldeRex/src/bin/Release/net48/veldeRex.exe
 else
-  xvfb-run -a -s "-screen 0 480x640x24" mono ../001_veldeRex/src/bin/Release/net48/veldeRex.exe
+  xvfb-run -a -s "-screen 0 480x640x24" mono ../veldeRex/src/bin/Release/net48/veldeRex.exe
 fi

@@ -9,8 +9,8 @@ runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net452/xunit.console.e
 # xunit runs in the folder of the tests' assembly, so each runs from a fresh copy of its build;
 # in the runner's own AppDomain, as unloading one hangs Mono now and then
 rm -rf test-run && mkdir test-run
-cp -r 002_IxroVex/tests/bin/Release/net48 test-run/ixrovex
-cp -r 001_veldeRex/tests/bin/Release/net48 test-run/velderex
+cp -r IxroVex/tests/bin/Release/net48 test-run/ixrovex
+cp -r veldeRex/tests/bin/Release/net48 test-run/velderex
 export LOCKDOWN_PASSWORD=test-password
 dotnet stubs/LockdownServer/bin/Release/net10.0/LockdownServer.dll --password "$LOCKDOWN_PASSWORD" --data test-run/server-data > test-run/server.log 2>&1 &
 server=$!
