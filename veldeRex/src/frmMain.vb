@@ -1,7 +1,6 @@
 Imports IxroVex.Barcode
 Imports IxroVex.Barcode.ScannerServices
 Imports System.Data.SqlServerCe
-Imports SerialCommsSample
 
 Public Class frmMain
 
