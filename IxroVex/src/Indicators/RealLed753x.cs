@@ -1,5 +1,4 @@
 using System;
-using System.Text;
 using IxroVex.Utility;
 
 namespace IxroVex.Indicators
@@ -57,7 +56,6 @@ namespace IxroVex.Indicators
             // Set bits of from XOR to mark what changed, and one request goes out per changed bit,
             // so 3 to 0 sends two.
             int differences = from ^ to;
-            int ledId = 0;
             int ledMask = 0xa0;
             while (differences != 0)
             {
@@ -73,15 +71,13 @@ namespace IxroVex.Indicators
                         case "yellow": ledMask |= 0x03; break;
                     }
 
-                    byte[] buf = new byte[260];
-                    int bytesReturned = 102;
-                    buf = BitConverter.GetBytes(ledMask);
+                    byte[] buf = BitConverter.GetBytes(ledMask);
+                    int bytesReturned = 0;
 
                     if (!Win32.DeviceIoControl(_I2C, 0x00000803, buf, buf.Length, null, 0, ref bytesReturned, null))
                         Win32.ThrowException("Device IO Control");                    
                 }
                 differences >>= 1;
-                ledId++;
             }
         }
 

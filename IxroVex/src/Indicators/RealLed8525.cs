@@ -54,7 +54,6 @@ namespace IxroVex.Indicators
             // Each set bit of from XOR to is one change, and each sends its own control request;
             // from 1 to 2 gives 3, so two requests.
             int differences = from ^ to;
-            int ledId = 0;
             int ledMask = 0xa0;
             while (differences != 0)
             {
@@ -70,15 +69,13 @@ namespace IxroVex.Indicators
                         case "yellow": ledMask |= 0x03; break;
                     }
 
-                    byte[] buf = new byte[260];
-                    int bytesReturned = 102;
-                    buf = BitConverter.GetBytes(ledMask);
+                    byte[] buf = BitConverter.GetBytes(ledMask);
+                    int bytesReturned = 0;
 
                     if (!Win32.DeviceIoControl(_I2C, 0x00000803, buf, buf.Length, null, 0, ref bytesReturned, null))
                         Win32.ThrowException("Device IO Control");                    
                 }
                 differences >>= 1;
-                ledId++;
             }
         }
 

@@ -54,7 +54,7 @@ namespace IxroVex.Peripherals
 		public bool SetVModemPowerState(int ps)
 		{
 			// Only 1 means on; any other value, including 0, -1 or 2, switches the hardware off.
-			bool powerState = (ps == 1)?true:false;
+			bool powerState = ps == 1;
 			PconCmd_SetVmodemPower(powerState);
 			// The native call returns nothing, so this always reports true and cannot signal a
 			// failure.
@@ -74,7 +74,7 @@ namespace IxroVex.Peripherals
 		/// <param name="ps">Power state can be Off/On</param>
 		public bool SetUsbHostPowerState(int ps)
 		{
-			bool powerState = (ps == 1)?true:false;
+			bool powerState = ps == 1;
 			PconCmd_SetUsbHostPower(powerState);
 			return true;
 		}
@@ -92,7 +92,7 @@ namespace IxroVex.Peripherals
 		/// <param name="ps">Power state can be Off/On</param>
 		public bool SetSerialPortPowerState(int ps)
 		{
-			bool powerState = (ps == 1)?true:false;
+			bool powerState = ps == 1;
 			PconCmd_SetSerialPower(powerState);
 			return true;
 		}
