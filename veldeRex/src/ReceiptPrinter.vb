@@ -199,45 +199,45 @@ Public Class ReceiptPrinter
     End Sub
 
     Private Sub PrintSubtotal(ByVal Subtotal As Single)
-        Dim Total As String
-        Total = SetPosition(LEFT_BORDER_POSITION) & "Subtotal" & RightAlign(RIGHT_BORDER_POSITION, FormatNumber(Subtotal, 2, TriState.True)) & vbCrLf
+        Dim PrintString As String
+        PrintString = SetPosition(LEFT_BORDER_POSITION) & "Subtotal" & RightAlign(RIGHT_BORDER_POSITION, FormatNumber(Subtotal, 2, TriState.True)) & vbCrLf
 
         _comport.Output(SetPosition(SUBTOTAL_DIVIDER_POSITION) & "--------" & vbCrLf)
-        _comport.Output(Total)
+        _comport.Output(PrintString)
     End Sub
 
     Private Sub PrintTotal(ByVal Total As Single)
-        Dim SizeString As String
+        Dim PrintString As String
         ' Spacing 6 and bold apply from here. Both are reset to 0 at the end of the line so that
         ' later lines print normally.
-        SizeString = SetPosition(LEFT_BORDER_POSITION) & _
+        PrintString = SetPosition(LEFT_BORDER_POSITION) & _
                       SetSpacing(TOTAL_LINE_SPACING) & _
                        "*** TOTAL ***" & _
                        SetBold(1) & _
                        RightAlign(51, FormatNumber(Total, 2, TriState.True)) & SetSpacing(0) & SetBold(0) & vbCrLf
 
-        _comport.Output(SizeString)
+        _comport.Output(PrintString)
 
     End Sub
 
     Private Sub PrintBalance(ByVal BeginningBal As Single, ByVal EndingBal As Single)
-        Dim Total As String
-        Total = SetPosition(BALANCE_LINE_POSITION) & _
+        Dim PrintString As String
+        PrintString = SetPosition(BALANCE_LINE_POSITION) & _
                        "*** BEG BAL ***" & _
                        RightAlign(BALANCE_POSITION, FormatNumber(BeginningBal, 2, TriState.True)) & vbCrLf & _
                        SetPosition(BALANCE_LINE_POSITION) & _
                        "*** END BAL ***" & _
                        RightAlign(BALANCE_POSITION, FormatNumber(EndingBal, 2, TriState.True)) & vbCrLf
 
-        _comport.Output(Total)
+        _comport.Output(PrintString)
 
     End Sub
 
     Private Sub PrintTotalItems(ByVal iTotalQty As Integer)
-        Dim Total As String = SetPosition(LEFT_BORDER_POSITION) & _
+        Dim PrintString As String = SetPosition(LEFT_BORDER_POSITION) & _
                        "TOTAL NUMBER OF ITEMS SOLD = " & iTotalQty & vbCrLf
 
-        _comport.Output(Total)
+        _comport.Output(PrintString)
     End Sub
 
     Private Sub PrintResident(ByVal IdNumber As String, ByVal FirstName As String, ByVal LastName As String)
@@ -322,36 +322,36 @@ Public Class ReceiptPrinter
     ''' </summary>
     Public Sub PrintSignatureLine()
         Dim sSigPrintString As String
-        Dim clb As String = Globals.Options.ReceiptMessage
+        Dim sMessage As String = Globals.Options.ReceiptMessage
 
-        Dim words As New List(Of String)
+        Dim lines As New List(Of String)
         Dim lineLength As Integer = 0
 
         ' Cuts at every index that is a multiple of 40, so the first line holds 41 characters and
         ' later lines hold 40. The remainder is added at the last index. A 100-character message
         ' gives lines of 41, 40 and 19. An empty message adds no lines, and a Nothing message
         ' throws.
-        For i = 0 To clb.Length - 1
+        For i = 0 To sMessage.Length - 1
             lineLength += 1
             If i > 0 AndAlso i Mod 40 = 0 Then
-                words.Add(clb.Substring(i - lineLength + 1, lineLength))
+                lines.Add(sMessage.Substring(i - lineLength + 1, lineLength))
                 lineLength = 0
-            ElseIf i = clb.Length - 1 Then
-                words.Add(clb.Substring(i - lineLength + 1, lineLength))
+            ElseIf i = sMessage.Length - 1 Then
+                lines.Add(sMessage.Substring(i - lineLength + 1, lineLength))
             End If
 
         Next
 
-        For Each str As String In words
+        For Each str As String In lines
             ' sSigPrintString starts as Nothing, which string concatenation treats as empty.
-            sSigPrintString += SetPosition(3)
+            sSigPrintString += SetPosition(LEFT_BORDER_POSITION)
             sSigPrintString += str
             sSigPrintString += vbCrLf
         Next
         'Print signature line
         sSigPrintString += vbCrLf
         sSigPrintString += vbCrLf
-        sSigPrintString += SetPosition(3)
+        sSigPrintString += SetPosition(LEFT_BORDER_POSITION)
         sSigPrintString += "___________________________________________"
         sSigPrintString += vbCrLf
         sSigPrintString += vbCrLf
