@@ -456,13 +456,13 @@ Public Class Order
             Tax += OrderItem.Tax
         Next
         ' Totals are summed in cents, rounded, then converted to currency units.
-        SubTotal = MoneyRounding((SubTotal)) / 100
-        Total = MoneyRounding((Total)) / 100
-        Tax = MoneyRounding((Tax)) / 100
+        SubTotal = MoneyRounding(SubTotal) / 100
+        Total = MoneyRounding(Total) / 100
+        Tax = MoneyRounding(Tax) / 100
     End Sub
 
     Private Function CheckBalance() As Boolean
-        Dim cpop As Boolean = False
+        Dim withinBalance As Boolean = False
         Dim OrderItem As OrderLineItem
         Dim Total As Integer
 
@@ -472,11 +472,11 @@ Public Class Order
 
         ' A total equal to the balance is allowed.
         If Total <= _CustomerBalance Then
-            cpop = True
+            withinBalance = True
         ElseIf Total > _CustomerBalance Then
-            cpop = False
+            withinBalance = False
         End If
-        Return cpop
+        Return withinBalance
     End Function
 
     Public Function CheckNonCommissaryLimit(ByVal CurrentItem As OrderLineItem) As Integer
@@ -734,14 +734,14 @@ Public Class Order
         ' An empty order gives a zero-length array.
         Dim OrderCollection(OrderHash.Count - 1) As ReceiptItem
         Dim i As Integer = 0
-        Dim Balance, OriginalBalance As Single
+        Dim BeginningBalance, EndingBalance As Single
         Dim Total As Single
         Dim SubTotal, TaxRate As Single
         Dim PrintCheck As Boolean
         Dim Qty As Integer
         Dim Tax As Single
-        Balance = _CustomerBalance
-        OriginalBalance = _CustomerBalance
+        BeginningBalance = _CustomerBalance
+        EndingBalance = _CustomerBalance
 
         For Each OrderItem In OrderHash.Values
             NewItem = New ReceiptItem
@@ -765,10 +765,9 @@ Public Class Order
             i += 1
         Next
 
-        Balance /= 100
-        ' Balance is the balance before this order and OriginalBalance the balance after it.
+        BeginningBalance /= 100
         ' Example: 5000 and a total of 1250 give 50.00 and 37.50.
-        OriginalBalance = (OriginalBalance - Total) / 100
+        EndingBalance = (EndingBalance - Total) / 100
 
         Tax = Tax / 100
         SubTotal = SubTotal / 100
@@ -780,10 +779,10 @@ Public Class Order
         'Dont print the balance when loading a finalized order.
         If _PrintBalance Then
             'Just send in the customer name
-            PrintCheck = Printer.PrintReceipt(Options.LockdownDBName, _DateFinalized, UserName, ReceiptNumber, Options.HandheldCode, OrderCollection, Qty, TaxRate, Tax, SubTotal, Total, _CustomerName, "", _CustomerSSN.Trim, Balance, OriginalBalance, True)
+            PrintCheck = Printer.PrintReceipt(Options.LockdownDBName, _DateFinalized, UserName, ReceiptNumber, Options.HandheldCode, OrderCollection, Qty, TaxRate, Tax, SubTotal, Total, _CustomerName, "", _CustomerSSN.Trim, BeginningBalance, EndingBalance, True)
         Else
             ' Same call as above except for the last argument, which suppresses the balance.
-            PrintCheck = Printer.PrintReceipt(Options.LockdownDBName, _DateFinalized, UserName, ReceiptNumber, Options.HandheldCode, OrderCollection, Qty, TaxRate, Tax, SubTotal, Total, _CustomerName, "", _CustomerSSN.Trim, Balance, OriginalBalance, False)
+            PrintCheck = Printer.PrintReceipt(Options.LockdownDBName, _DateFinalized, UserName, ReceiptNumber, Options.HandheldCode, OrderCollection, Qty, TaxRate, Tax, SubTotal, Total, _CustomerName, "", _CustomerSSN.Trim, BeginningBalance, EndingBalance, False)
         End If
 
         If PrintCheck Then

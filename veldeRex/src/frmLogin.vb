@@ -24,10 +24,10 @@ Public Class frmLogin
         End If
 
         Dim OK As Boolean = False
-        Dim sCriteria, sSQL As String
+        Dim sPassword, sSQL As String
         Dim sUsername As String = Me.txtUsername.Text.Trim.ToUpper()
-        sCriteria = Me.txtPass.Text.Trim.ToUpper()
-        sSQL = "SELECT * FROM users WHERE HandheldUserName='" & EscapeQuotes(sUsername) & "' AND HandheldPassword='" & EscapeQuotes(sCriteria) & "'"
+        sPassword = Me.txtPass.Text.Trim.ToUpper()
+        sSQL = "SELECT * FROM users WHERE HandheldUserName='" & EscapeQuotes(sUsername) & "' AND HandheldPassword='" & EscapeQuotes(sPassword) & "'"
 
         Try
             dr = Globals.Db.GetReader(sSQL)
@@ -78,7 +78,6 @@ Public Class frmLogin
     End Sub
 
     Private Sub Login_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim iStatus As Integer
         Try
             Text = "Lockdown Cart " & Globals.GetCurrentVersion()
 

@@ -58,9 +58,9 @@ Public Class frmMain
                 Dim recNum = Db.SQLScalar("SELECT MAX(ReceiptNumber) FROM Transactions")
                 ' MAX over an empty Transactions table returns DBNull, not Nothing.
                 If recNum.GetType IsNot GetType(DBNull) Then
-                    Dim temp As New Order(-1, recNum, True)
-                    temp.LoadNonFinalizedOrder("name", recNum, False)
-                    If temp.PrintReceipt(recNum) = Order.OrderMessage.PrintSuccess Then
+                    Dim receiptOrder As New Order(-1, recNum, True)
+                    receiptOrder.LoadNonFinalizedOrder("name", recNum, False)
+                    If receiptOrder.PrintReceipt(recNum) = Order.OrderMessage.PrintSuccess Then
                         GoodBeep()
                     Else
                         BadBeep()
@@ -189,7 +189,7 @@ Public Class frmMain
 
         Try
             ' The wristband text is cut at the first "-" and looked up by its first part; if no
-            ' entity matches, the whole text is tried at 194. For "1234-07", "1234" is tried
+            ' entity matches, the whole text is tried. For "1234-07", "1234" is tried
             ' first, then "1234-07". Single quotes are doubled so they stay inside the SQL
             ' literal.
             rst = Db.GetReader("SELECT * FROM Entities WHERE SSNString = '" & _CustomerWristband.Split("-")(0).Replace("'", "''") & "'")

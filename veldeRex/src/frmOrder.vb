@@ -9,16 +9,16 @@ Public Class frmOrder
 
     Dim _NumberOfItems As Integer
     Dim _Total As Integer
-    Dim _Customer As String
+    Dim _CustomerName As String
     Dim _TotalTax As Double
 
     Private _CustomerID As Integer
     Public Property CustomerName() As String
         Get
-            Return _Customer
+            Return _CustomerName
         End Get
         Set(ByVal Value As String)
-            _Customer = Value
+            _CustomerName = Value
         End Set
     End Property
     Public Property CustomerID() As Integer
@@ -123,7 +123,7 @@ Public Class frmOrder
         ' turned back on at the end.
         _Scanner.Enabled = False
 
-        Dim osrc As Order.OrderMessage
+        Dim Msg As Order.OrderMessage
         'Raised when a scan has occurred.  Can happen from a keyboard wedge scan 
         'or an actual scanner event.
         Dim input As String = e.Text.Trim()
@@ -135,15 +135,15 @@ Public Class frmOrder
 
         ' _Qty of 0 means no quantity was typed, so the scan counts as one item.
         If _Qty = 0 Then
-            osrc = _Order.ScanItem(input, 1)
+            Msg = _Order.ScanItem(input, 1)
         Else
-            osrc = _Order.ScanItem(input, _Qty)
+            Msg = _Order.ScanItem(input, _Qty)
         End If
 
         'The ScanItem command has just scanned a specific item.  It adds the item to the 
         'order OR it removes the item from the order.  ScanItem returns whether or not the 
         'item was successfully added/removed.
-        Select Case osrc
+        Select Case Msg
             Case Order.OrderMessage.Success, Order.OrderMessage.Removed
                 Globals.GoodBeep()
                 RefreshListView()
@@ -161,7 +161,7 @@ Public Class frmOrder
                 HideInfoPanel()
                 _Qty = 0
 
-                If osrc = Order.OrderMessage.Removed Then
+                If Msg = Order.OrderMessage.Removed Then
                     System.Threading.Thread.Sleep(500)
                 End If
 
@@ -383,8 +383,6 @@ Public Class frmOrder
 
     Private Sub timInfoPanel_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timInfoPanel.Tick
 
-        Dim panelMutex As New System.Threading.Mutex
-
         ' Beeps on the first tick and hides the panel on the 32nd. The count is then reset to 0
         ' for the next message.
         _InfoPanelTicks += 1
@@ -560,7 +558,7 @@ Public Class frmOrder
 
             ShowInfoPanel("Quantity " & _Qty, FontSizes.Large, False, Beeps.DoubleBeep)
 
-        ElseIf e.KeyChar = Chr(8) Then
+        ElseIf e.KeyChar = ControlChars.Back Then
             ' Nothing sets the Integer to 0, which the next scan treats as a quantity of 1.
             _Qty = Nothing
             ShowInfoPanel("Quantity 1", FontSizes.Large, False, Beeps.GoodBeep)

@@ -49,7 +49,7 @@ Public Class printer
     Private Sub RefreshPrinterList()
         Dim sqlString As String = "SELECT * FROM Printers"
         Dim dr As SqlCeDataReader
-        Dim cp As Comm
+        Dim comPort As Comm
         Dim frm As frmInfo
 
         cmbPrinter.Items.Clear()
@@ -70,12 +70,12 @@ Public Class printer
             If PollDevices = True Then
                 ' A printer counts as connected only if PortOpen still reads True after the open
                 ' attempt; the port is closed again straight after.
-                cp = New Comm(CInt(dr.Item("Port")), 19600, "None", 8, 1)
-                cp.PortOpen = True
-                If cp.PortOpen = True Then
+                comPort = New Comm(CInt(dr.Item("Port")), 19600, "None", 8, 1)
+                comPort.PortOpen = True
+                If comPort.PortOpen = True Then
                     cmbPrinter.Items.Add(CStr(dr.Item("Name")).Trim)
                 End If
-                cp.PortOpen = False
+                comPort.PortOpen = False
                 ' Add keeps ports unique and within 2 to 9, so eight rows at 12 each reach at most
                 ' 96 before the final 100.
                 frm.ProgressBar1.Value += 12
