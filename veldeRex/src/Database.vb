@@ -661,7 +661,6 @@ Public Class Database
     strbSQLTxn.Append(Options.CurrentReceiptNumber)
     strbSQLTxn.Append(")")
     SqlNonQuery(strbSQLTxn.ToString)
-    strbSQLTxn = Nothing
     If Me Is Db Then
       TransactionID = TransactionID + 1
     End If
@@ -674,7 +673,7 @@ Public Class Database
   ''' <param name="EntityId"></param>
   ''' <remarks></remarks>
   Public Sub DecrementTransactionQty(ByVal ProductID As Integer, ByVal EntityID As Integer, ByVal Qty As Integer)
-    Dim svgPurchaseQty As Integer
+    Dim purchaseQty As Integer
     Dim sqlQuery As String
 
     ' ExecuteScalar returns the first matching row only; that row alone is changed.
@@ -682,10 +681,10 @@ Public Class Database
     Dim cmd As New SqlCeCommand("SELECT Qty FROM Transactions WHERE TransactionID = @TransactionID", _DbConnection)
     cmd.Parameters.Add(New SqlCeParameter("@TransactionID", CInt(SQLScalar(sqlQuery))))
     If _TransactionInProgress Then cmd.Transaction = _Txn
-    svgPurchaseQty = CInt(cmd.ExecuteScalar())
+    purchaseQty = CInt(cmd.ExecuteScalar())
 
     ' Example: with 3 held, removing 3 deletes the row, and removing 1 updates it to 2.
-    If (svgPurchaseQty - Qty = 0) Then
+    If (purchaseQty - Qty = 0) Then
       cmd.CommandText = "DELETE FROM Transactions WHERE TransactionID = @TransactionID AND IsSynced = 0"
       cmd.ExecuteNonQuery()
 
@@ -782,7 +781,7 @@ Public Class Database
         If Not (CompactionAttempted) Then
           CompactDatabase()
         Else
-          Throw New Exception("CONTACT TECH SUPPORT" + Chr(13) + Chr(10) + "CORRUPT DATABASE")
+          Throw New Exception("CONTACT TECH SUPPORT" + vbCrLf + "CORRUPT DATABASE")
         End If
       Else : Throw ex
       End If
@@ -983,7 +982,6 @@ Public Class Database
     Dim FieldArray() As Field
     Dim ds As New DataSet
     Dim FirstTable As Boolean = False
-    Dim myfrm As New frmInfo
     Dim row As DataRow
     Dim sql As String
     RemoteDB.OpenConnection()
@@ -991,7 +989,6 @@ Public Class Database
       ' Every table added by GetDataSetSchema reaches UpdateTables, even when no rows are loaded for
       ' it. A refreshed table that stays empty here is therefore emptied locally.
       GetDataSetSchema(ds)
-      row = ds.Tables.Item("Users").NewRow
 
       ' this first big chunk of code copies all the tables except orders into our dataset
       For Each table As String In _Tables
@@ -1087,7 +1084,7 @@ Public Class Database
       End Try
 
       'Handle Order History
-      Dim hhtotalordervalue As Integer
+      Dim balanceScale As Integer
       'Fix #18019 remotedb is no longer use when it sync.
       'Avoid creating marginal memory leaks.
       Dim TotalOrders As Hashtable = UpdateOrderHistory(RemoteDB, New DateTime(2007, 5, 20))
@@ -1096,9 +1093,9 @@ Public Class Database
       If RemoteDB.SQLScalar("SELECT Value FROM Registry WHERE Name = 'DBVersion'") >= 99 Then
         ' This scale is applied to the remote Balance when each Entities row is built. It is 100
         ' when DBVersion is 99 or more, and 1 otherwise.
-        hhtotalordervalue = 100
+        balanceScale = 100
       Else
-        hhtotalordervalue = 1
+        balanceScale = 1
       End If
 
       ' Only entities with an active account of that number and a nonzero balance are kept locally.
@@ -1124,10 +1121,10 @@ Public Class Database
           row("Birthday") = reader("Birthday")
           row("PrivilegeLevel") = reader("PrivilegeLevel")
           row("Gender") = reader("Gender")
-          ' The remote balance is scaled by hhtotalordervalue, and the unposted deduction from
+          ' The remote balance is scaled by balanceScale, and the unposted deduction from
           ' OrderSql is subtracted without scaling. Example: Balance 12 with a scale of 100 gives
           ' 1200, and a Deduction of 540 leaves 660 in the local row.
-          row("Balance") = (reader("Balance") * hhtotalordervalue) - TxnsInDB(reader("EntityID"))
+          row("Balance") = (reader("Balance") * balanceScale) - TxnsInDB(reader("EntityID"))
 
           'check it its in the order history, if it is add it to the row, if not set it to 0
           If TotalOrders.ContainsKey(reader("EntityID")) Then
@@ -1344,7 +1341,6 @@ Public Class Database
 
     RemoteDB = New RemoteDatabase(sqlconnect)
     RemoteDB.OpenConnection()
-    dr = ds.Tables(0).NewRow()
 
     ' This delete runs through Db and outside the transactions opened below, so it stays even when
     ' the sync fails and rolls back.
@@ -1408,7 +1404,7 @@ Public Class Database
       ElseIf TypeOf ex Is SqlClient.SqlException Then
         Throw New Exception("Sync to Lockdown Failed: " & CType(ex, SqlClient.SqlException).Errors(0).ToString)
       Else
-        Throw New Exception("Sync to Lockdown Failed: " & CType(ex, Exception).Message)
+        Throw New Exception("Sync to Lockdown Failed: " & ex.Message)
       End If
     Finally
       RemoteDB.CloseConnection()

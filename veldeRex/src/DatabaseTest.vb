@@ -31,7 +31,7 @@ Public Class DatabaseTest
 #End Region
 
     ' ReadOnly Property to check for Transaction in progress 
-    Public   ReadOnly Property TransactionInProgress() As  Boolean
+    Public ReadOnly Property TransactionInProgress() As Boolean
         Get
             Return _bTransactionInProgress
         End Get
@@ -41,7 +41,7 @@ Public Class DatabaseTest
     'Attempt to join a transaction.  If an transaction hasn't been started yet
     'will start a new transaction.
     'Use transactions around the data layer calls if defining business rules
-    Public   Sub JoinTransaction()
+    Public Sub JoinTransaction()
         ' Example: Join then Join gives a count of 2. The first Commit lowers it to 1 and commits
         ' nothing. The second Commit lowers it to 0 and commits.
         If _bTransactionInProgress Then
@@ -59,7 +59,7 @@ Public Class DatabaseTest
     'Begin DB transaction.  Do not use BeginTransaction anywhere other than this class.
     'Use JoinTransaction to start a transaction.
     'Use commit or rollback to clean up transactions.
-    Private   Sub BeginTransaction()
+    Private Sub BeginTransaction()
         Dim cn As IDbConnection
         If _bTransactionInProgress Then
             Debug.WriteLine("BeginTransaction called with a transaction already in progress")
@@ -80,7 +80,7 @@ Public Class DatabaseTest
     'CommitTransaction attempts to commit the current transaction.  If doing a
     'joint transaction, will only actually commit the transaction if this is the
     'last call to commit.
-    Public   Sub CommitTransaction()
+    Public Sub CommitTransaction()
         'if no transaction in progress, get out
         If Not _bTransactionInProgress Then
             Debug.WriteLine("CommitTransaction called with NO transaction in progress.")

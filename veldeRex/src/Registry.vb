@@ -131,8 +131,6 @@ Public Class Registry
 
                 If Database.SqlNonQuery(sQuery.ToString) = 0 Then Cache = False
 
-                sQuery = Nothing
-
             End If
             If Cache = True Then
                 If dctRegistryCache.ContainsKey(Trim(sName)) Then

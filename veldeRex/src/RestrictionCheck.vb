@@ -184,15 +184,11 @@ Public Class RestrictionCheck
     ''' it after each decrement.
     ''' </summary>
     Private Function GetCost(ByVal ProductUPC As String, ByVal UseTax As Boolean) As Integer
-        Dim prod As Product
-        Dim qty As Integer
         Dim NetCost As Integer
-        prod = _Product
-        qty = _Qty
         If UseTax Then
-            NetCost = prod.Price * qty + CalculateTax(prod.Price, qty, prod.TaxRate)
+            NetCost = _Product.Price * _Qty + CalculateTax(_Product.Price, _Qty, _Product.TaxRate)
         Else
-            NetCost = prod.Price * qty
+            NetCost = _Product.Price * _Qty
         End If
         Return NetCost
     End Function

@@ -37,7 +37,7 @@ Public Class Synchronizer
         If _hostfound Then
             Try
                 Dim start As Date = Date.Now
-                RaiseEvent StatusChanged("Synchronizing with Lockdown" & Chr(13) & Chr(10) & "SendingTransactions")
+                RaiseEvent StatusChanged("Synchronizing with Lockdown" & vbCrLf & "SendingTransactions")
                 Db.SynchronizeTransactions()
                 RaiseEvent SyncComplete("Sync completed in " & Date.Now.Subtract(start).TotalSeconds & " seconds.")
             Catch ex As Exception
@@ -61,7 +61,7 @@ Public Class Synchronizer
         If _hostfound Then
             Try
                 Dim start As Date = Date.Now
-                RaiseEvent StatusChanged("Synchronizing with Lockdown" & Chr(13) & Chr(10) & "SendingTransactions")
+                RaiseEvent StatusChanged("Synchronizing with Lockdown" & vbCrLf & "SendingTransactions")
                 ' Transactions are sent before any data is received, so a failure while sending
                 ' skips every later step.
                 Db.SynchronizeTransactions()
