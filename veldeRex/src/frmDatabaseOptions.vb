@@ -38,7 +38,6 @@ Public Class frmDatabaseOptions
         Try
             Dim SQLStr As String
             Dim RS As SqlDataReader
-            Dim i As Integer
 
             Dim LastSiteID As Integer = SiteDB.SQLScalar("SELECT MAX(SiteID) FROM Sites")
             SQLStr = "SELECT Name, SiteID FROM Sites WHERE IsActive = 1"
@@ -47,7 +46,6 @@ Public Class frmDatabaseOptions
             ' index. For example, a MAX of 7 gives slots 0 to 7, and inactive or missing IDs stay
             ' Nothing.
             Dim Servers(LastSiteID) As String
-            i = 0
 
             While RS.Read
                 cmbDatabases.Items.Add(RS("Name"))
@@ -94,14 +92,14 @@ Public Class frmDatabaseOptions
 
         ' During initial setup, only the choice is saved. There is no sync and no history delete.
         If _InitialSetup = False Then
-            ' 6 is DialogResult.Yes. No and Cancel both leave the current database unchanged.
-            If MessageBox.Show("You must synchronize transactions before changing databases", "Confirm Sync", MessageBoxButtons.YesNoCancel, MessageBoxIcon.None, MessageBoxDefaultButton.Button2) = 6 Then
+            ' No and Cancel both leave the current database unchanged.
+            If MessageBox.Show("You must synchronize transactions before changing databases", "Confirm Sync", MessageBoxButtons.YesNoCancel, MessageBoxIcon.None, MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
                 Try
                     Sync = New Synchronizer()
                     ' Pending transactions are pushed before the history delete so they are not
                     ' lost.
                     Sync.SynchronizeTransactions()
-                    If MessageBox.Show("Changing databases will require clearing the transaction history and a sync to the new database", "Confirm", MessageBoxButtons.YesNoCancel, MessageBoxIcon.None, MessageBoxDefaultButton.Button2) = 6 Then
+                    If MessageBox.Show("Changing databases will require clearing the transaction history and a sync to the new database", "Confirm", MessageBoxButtons.YesNoCancel, MessageBoxIcon.None, MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
                         Name = CStr(cmbDatabases.SelectedItem).Trim
                         Globals.Options.LockdownDBName = Name.Trim
                         Globals.Options.LockdownDB = _Servers(CStr(cmbDatabases.SelectedItem).Trim)
