@@ -16,8 +16,7 @@ Public Class Receipt
     Public ReadOnly Property Total() As Single
         Get
             ' The total is stored in hundredths, so 1234 is returned as 12.34.
-            Dim dTotal As Single = _Total / 100.0F
-            Return dTotal
+            Return _Total / 100.0F
         End Get
         'Receipt total not to be modified outside receipt
     End Property

@@ -7,7 +7,7 @@ Public Class ReceiptList
         ' Clearing first makes each call replace the previous cardholder's receipts rather than
         ' add to them.
         Receipts.Clear()
-        Dim dataset As SqlCeDataReader
+        Dim reader As SqlCeDataReader
         Dim receipt As Receipt
         Dim entityID As Integer = -1
         Dim receiptNum As Integer = -1
@@ -18,42 +18,42 @@ Public Class ReceiptList
         'while receipts remain tied to the user's entity ID
         entityID = Db.SQLScalar("SELECT EntityID From Entities WHERE SSNString = '" & Replace(ID, "'", "''") & "'")
         'Get transactions from database
-        dataset = Db.GetReader("SELECT * FROM Transactions WHERE EntityID = " & entityID & " ORDER BY ReceiptNumber")
+        reader = Db.GetReader("SELECT * FROM Transactions WHERE EntityID = " & entityID & " ORDER BY ReceiptNumber")
         receiptNum = -1
         ' Starting at -1 makes the first row open a new receipt, as long as no stored
         ' ReceiptNumber is -1.
         lastReceiptNum = -1
         'Loop through the transactions and add them to the receipt list
         'Create a new receipt when a new receipt number is encountered
-        If dataset.Read Then
+        If reader.Read Then
             ' Grouping only compares each row with the previous one, so rows must arrive sorted by
             ' ReceiptNumber. A number that reappeared later would be added to the Hashtable again,
             ' and Add throws on a duplicate key.
             Do
-                receiptNum = dataset.Item("ReceiptNumber")
+                receiptNum = reader.Item("ReceiptNumber")
                 'Add transaction to receipt if receipt number matches
                 If receiptNum = lastReceiptNum Then
-                    receipt.AddTransaction(dataset.Item("ResidentPrice"), _
-                                           dataset.Item("Qty"), _
-                                           dataset.Item("TaxRate"), _
-                                           dataset.Item("DateFinalized"))
+                    receipt.AddTransaction(reader.Item("ResidentPrice"), _
+                                           reader.Item("Qty"), _
+                                           reader.Item("TaxRate"), _
+                                           reader.Item("DateFinalized"))
                 Else
                     'Create new receipt object
                     receipt = New Receipt()
                     ' Keys are boxed Integers, so PrintReceipt must look them up with an Integer,
                     ' not a String.
-                    receipt.Number = dataset.Item("ReceiptNumber")
+                    receipt.Number = reader.Item("ReceiptNumber")
                     'Add receipt 
-                    Receipts.Add((receipt.Number), receipt)
-                    receipt.AddTransaction(dataset.Item("ResidentPrice"), _
-                                                      dataset.Item("Qty"), _
-                                                      dataset.Item("TaxRate"), _
-                                                      dataset.Item("DateFinalized"))
+                    Receipts.Add(receipt.Number, receipt)
+                    receipt.AddTransaction(reader.Item("ResidentPrice"), _
+                                                      reader.Item("Qty"), _
+                                                      reader.Item("TaxRate"), _
+                                                      reader.Item("DateFinalized"))
                 End If
                 lastReceiptNum = receiptNum
-            Loop While dataset.Read
+            Loop While reader.Read
         End If
-        dataset.Close()
+        reader.Close()
     End Sub
 
 

@@ -1,7 +1,5 @@
 Public Class frmInfo
 
-    Private _Message As String
-
     Public Property Message() As String
         Get
             Return Me.txtMessage.Text

@@ -151,7 +151,7 @@ Public Class frmLogin
         End If
     End Sub
 
-    Private Sub timRelocate_Tick_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timRelocate.Tick
+    Private Sub timRelocate_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timRelocate.Tick
         If Me.Location.X <> 0 Or Me.Location.Y <> 0 Then
             Me.Location = New Point(0, 0)
         End If

@@ -337,7 +337,7 @@ Public Class frmMain
         EnableScanner()
     End Sub
 
-    Private Sub timRelocate_Tick_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timRelocate.Tick
+    Private Sub timRelocate_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timRelocate.Tick
         ' The form is pulled back to (0,0) on every tick. The timer is stopped in Closing so it
         ' does not fire while the form closes.
         If Me.Location.X <> 0 Or Me.Location.Y <> 0 Then Me.Location = New Point(0, 0)

@@ -1,6 +1,6 @@
 Public Class frmStationConfig
 
-    Private Sub btnSave_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
+    Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
         ' A blank password is replaced with the Default button's value before closing.
         If txtSQLPassword.Text.Length = 0 Then
             txtSQLPassword.Text = "<SQL_PASSWORD>"
@@ -8,7 +8,7 @@ Public Class frmStationConfig
         Me.Close()
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDefault.Click
+    Private Sub cmdDefault_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDefault.Click
         txtSQLPassword.Text = "<SQL_PASSWORD>"
     End Sub
 End Class
