@@ -54,8 +54,8 @@ Public Class SystemHooks
         Dim wnd As IntPtr = GetHWnd(c)
         ' Centers on (122, 155.5), and Integer conversion rounds .5 to even. Example: width 200
         ' and height 100 give x 22 and y 105.5, which is stored as 106.
-        Dim y As Integer = 155.5 - height / 2
-        Dim x As Integer = 122 - width / 2
+        Dim y As Integer = SCREEN_HEIGHT / 2 - height / 2
+        Dim x As Integer = SCREEN_WIDTH / 2 - width / 2
 
         MoveWindow(wnd, x, y, width, height, 1)
 
