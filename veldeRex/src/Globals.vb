@@ -177,9 +177,6 @@ Public Class Globals
         Dim sSQL As String
         sSQL = "SELECT DISTINCT PriceListID FROM ProductPricing"
 
-        For Each ht As Hashtable In PriceListsHash.Values
-            ht = Nothing
-        Next
         PriceListsHash.Clear()
 
         Dim al As New ArrayList

@@ -4,7 +4,6 @@ Module start
 
     Sub main()
         Dim objLogin As New frmLogin
-        Dim Refresh As Boolean = False
 
         Dim objMain As frmMain
 
@@ -132,13 +131,10 @@ Module start
 
                             objMain.ShowDialog()
 
-                        Else
                         End If
 
-                    Else
                     End If
 
-                Else
                 End If
 
             Catch ex As Exception
@@ -172,8 +168,6 @@ Module start
 
             'Showing the taskbar
             SystemHooks.ShowTaskbar()
-        Else
-
         End If
 
 
